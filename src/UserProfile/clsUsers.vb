@@ -1,0 +1,61 @@
+Imports Microsoft.VisualBasic
+Namespace UserProfile
+Public Class UserInfo
+    Public UserID As String = "".ToString
+    Public UserPswd As String = "".ToString
+    Public UserName As String = "".ToString
+    Public UserGroup As String = "".ToString
+    Public GroupName As String = "".ToString
+    Public DateFormat As String = "".ToString
+    Public UserPrivilege As String = "S".ToString
+    Public UserAccess As AccessLevel = AccessLevel.Guests
+    Public Language As String = "CysaZo".ToString
+    Public Warehouse As String = "".ToString
+    Public RenewPswd As Boolean = False
+    Public AccessGranted As Boolean = False
+End Class
+Public Class LicenseInfo
+    Public Registration_Code As String = "".ToString
+    Public Activation_Code As String = "".ToString
+    ''' <summary>
+    ''' Set to the time each instance is created.
+    ''' </summary>
+    Public Date_Activated As Date = Now
+    Public Licensed_Users As Integer = 2
+End Class
+
+
+Public Class CompanyInfo
+    Inherits AddressInfo
+    Public CompanyName As String = "".ToString
+    ''' <summary>
+    ''' This address is separate from the inherited fields, so filling one leaves the other's
+    ''' Address unchanged.
+    ''' </summary>
+    Public CompanyAddress As New AddressInfo
+End Class
+Public Class AddressInfo
+    Public Block_No As String = "".ToString
+    Public Street As String = "".ToString
+    Public Unit_No As String = "".ToString
+    Public Building As String = "".ToString
+    Public Zip_Code As String = "".ToString
+    Public Country As String = "".ToString
+    Public ReadOnly Property Address() As String
+        Get
+            Dim _Address_Line_1 As String = "".ToString
+            Dim _Address_Line_2 As String = "".ToString
+            Dim _Address_Line_3 As String = "".ToString
+            ' No field may be Nothing, or its ToString call throws.
+            _Address_Line_1 = _Address_Line_1 & Block_No.ToString & " " & Street.ToString
+            _Address_Line_2 = _Address_Line_2 & Unit_No.ToString & " " & Building.ToString
+            _Address_Line_3 = _Address_Line_3 & Country.ToString & " " & Zip_Code.ToString
+            ' Lines are joined with CRLF. An empty field still leaves its separating space, so a
+            ' blank Block_No gives " Street" as line one.
+            Return _Address_Line_1.ToString & vbCrLf & _Address_Line_2.ToString & vbCrLf & _Address_Line_3.ToString
+        End Get
+    End Property
+
+End Class
+
+End Namespace
