@@ -12,7 +12,7 @@ Imports System.Web.UI.WebControls.WebControl
 ''' Each call opens its own connection and closes it in Finally. Any exception is swallowed, so
 ''' callers only ever see the default result.
 ''' </summary>
-Module modPublic
+Partial Module modPublic
 
 
     ''' <summary>
