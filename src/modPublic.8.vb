@@ -243,7 +243,7 @@ Partial Module modPublic
     ''' stays on one line of client script.
     ''' </summary>
     Private Function clean_msg(ByVal msg As String) As String
-        msg = msg.Replace("'", "\")
+        msg = msg.Replace("'", "\'")
         msg = msg.Replace(Convert.ToChar(10), "\n")
         msg = msg.Replace(Convert.ToChar(13), "\r\n")
         Return msg
