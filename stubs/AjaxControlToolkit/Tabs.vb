@@ -73,6 +73,15 @@ Public Class TabContainer
         RaiseEvent ActiveTabChanged(Me, EventArgs.Empty)
     End Sub
 
+    ' Inactive panels are hidden before they pre-render, so the inputs that are not sent to the
+    ' browser take no part in the next postback.
+    Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
+        MyBase.OnPreRender(e)
+        For Each panel As TabPanel In Tabs()
+            panel.Visible = panel Is ActiveTab
+        Next
+    End Sub
+
     Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
         Dim panels As List(Of TabPanel) = Tabs()
         writer.AddAttribute(HtmlTextWriterAttribute.Id, ClientID)

@@ -1,0 +1,45 @@
+Imports Xunit
+
+''' <summary>The Home page over HTTP: check connectivity, sign on and sign out.</summary>
+Public Class HomePageTests
+    Private ReadOnly User As New Browser
+
+    Public Sub New()
+        AddTestUser()
+        User.Open("Home.aspx")
+    End Sub
+
+    Private Function SignOn(ByVal password As String) As String
+        Return User.PostBack("Home.aspx", "btnSignOn", values:=New Dictionary(Of String, String) From {{"txtUser", "TUSER"}, {"txtPassword", password}})
+    End Function
+
+    <Fact>
+    Public Sub FirstLoadShowsTheCompany()
+        Assert.Contains(">" & Sql("SELECT cfg_description FROM sys_config WHERE cfg_code = 'COMPANY'") & "</h3>", User.Page)
+    End Sub
+
+    <Fact>
+    Public Sub SignOnLinksToItemQuery()
+        Assert.Contains("href=""Item_Query.aspx""", SignOn("secret"))
+        Assert.Empty(User.Alerts())
+    End Sub
+
+    <Fact>
+    Public Sub EmptyPasswordShowsTheCipherMessage()
+        Assert.DoesNotContain("Item_Query.aspx", SignOn(""))
+        Assert.Equal({"Password is required."}, User.Alerts())
+    End Sub
+
+    <Fact>
+    Public Sub WrongPasswordShowsInvalidLogin()
+        Assert.DoesNotContain("Item_Query.aspx", SignOn("guess"))
+        Assert.Equal({"Invalid Login/Password"}, User.Alerts())
+    End Sub
+
+    <Fact>
+    Public Sub SignOutRecordsIt()
+        SignOn("secret")
+        Assert.DoesNotContain("Item_Query.aspx", User.PostBack("Home.aspx", "btnSignOut"))
+        Assert.Equal("1", Sql("SELECT COUNT(*) FROM users WHERE user_id = 'TUSER' AND last_logout IS NOT NULL"))
+    End Sub
+End Class
