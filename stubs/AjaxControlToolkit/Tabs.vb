@@ -99,12 +99,10 @@ Public Class TabContainer
             writer.RenderEndTag()
         Next
         writer.RenderEndTag()
-        If ActiveTab IsNot Nothing Then
-            writer.AddAttribute(HtmlTextWriterAttribute.Class, "tabs_body")
-            writer.RenderBeginTag(HtmlTextWriterTag.Div)
-            ActiveTab.RenderControl(writer)
-            writer.RenderEndTag()
-        End If
+        writer.AddAttribute(HtmlTextWriterAttribute.Class, "tabs_body")
+        writer.RenderBeginTag(HtmlTextWriterTag.Div)
+        RenderChildren(writer)
+        writer.RenderEndTag()
         writer.RenderEndTag()
     End Sub
 End Class
