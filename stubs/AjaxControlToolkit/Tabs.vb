@@ -77,8 +77,9 @@ Public Class TabContainer
     ' browser take no part in the next postback.
     Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
         MyBase.OnPreRender(e)
-        For Each panel As TabPanel In Tabs()
-            panel.Visible = panel Is ActiveTab
+        Dim panels As List(Of TabPanel) = Tabs()
+        For index As Integer = 0 To panels.Count - 1
+            panels(index).Visible = (index = ActiveTabIndex)
         Next
     End Sub
 
