@@ -1,6 +1,5 @@
 ''' <summary>
-''' The start: keeps the session's sign-on account, shows the company the database names, and
-''' signs the user on and out.
+''' The start: shows the company the database names, and signs the user on and out.
 ''' </summary>
 Public Class Home
     Inherits System.Web.UI.Page
@@ -8,12 +7,7 @@ Public Class Home
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If IsPostBack Then Exit Sub
 
-        'A user who returns from another page stays signed on.
         Dim UserAccount As UserProfile.Login = Session("User Account")
-        If UserAccount Is Nothing Then
-            UserAccount = New UserProfile.Login
-            Session("User Account") = UserAccount
-        End If
         lnkItemQuery.Visible = UserAccount.User.AccessGranted
 
         If UserAccount.Check_Connectivity Then

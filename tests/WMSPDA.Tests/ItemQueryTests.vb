@@ -36,10 +36,12 @@ Public Class ItemQueryTests
 
     <Fact>
     Public Sub NotSignedOnLandsOnTheHomePage()
-        Dim stranger As New Browser
-        stranger.Open("Home.aspx")
-        Assert.Contains("id=""lblCompany""", stranger.Open("Item_Query.aspx"))
-        Assert.DoesNotContain("txtClient", stranger.Page)
+        For Each first In {"Home.aspx", ""}
+            Dim stranger As New Browser
+            If first <> "" Then stranger.Open(first)
+            Assert.Contains("id=""lblCompany""", stranger.Open("Item_Query.aspx"))
+            Assert.DoesNotContain("txtClient", stranger.Page)
+        Next
     End Sub
 
     <Fact>

@@ -1,0 +1,1 @@
+<%@ Application Inherits="WMSPDA.Global_asax" %>
