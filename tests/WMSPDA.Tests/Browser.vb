@@ -45,6 +45,11 @@ Public Class Browser
         Return Page
     End Function
 
+    ''' <summary>Signs TUSER on with this password through the Home page.</summary>
+    Public Function SignOn(ByVal password As String) As String
+        Return PostBack("Home.aspx", "btnSignOn", values:=New Dictionary(Of String, String) From {{"txtUser", "TUSER"}, {"txtPassword", password}})
+    End Function
+
     Private Sub Keep(ByVal client As WebClient)
         Dim setCookie As String = client.ResponseHeaders(HttpResponseHeader.SetCookie)
         If setCookie IsNot Nothing Then Cookies.SetCookies(New Uri(Site), setCookie)

@@ -9,10 +9,6 @@ Public Class HomePageTests
         User.Open("Home.aspx")
     End Sub
 
-    Private Function SignOn(ByVal password As String) As String
-        Return User.PostBack("Home.aspx", "btnSignOn", values:=New Dictionary(Of String, String) From {{"txtUser", "TUSER"}, {"txtPassword", password}})
-    End Function
-
     <Fact>
     Public Sub FirstLoadShowsTheCompany()
         Assert.Contains(">" & Sql("SELECT cfg_description FROM sys_config WHERE cfg_code = 'COMPANY'") & "</h3>", User.Page)
@@ -20,25 +16,25 @@ Public Class HomePageTests
 
     <Fact>
     Public Sub SignOnLinksToItemQuery()
-        Assert.Contains("href=""Item_Query.aspx""", SignOn("secret"))
+        Assert.Contains("href=""Item_Query.aspx""", User.SignOn("secret"))
         Assert.Empty(User.Alerts())
     End Sub
 
     <Fact>
     Public Sub EmptyPasswordShowsTheCipherMessage()
-        Assert.DoesNotContain("Item_Query.aspx", SignOn(""))
+        Assert.DoesNotContain("Item_Query.aspx", User.SignOn(""))
         Assert.Equal({"Password is required."}, User.Alerts())
     End Sub
 
     <Fact>
     Public Sub WrongPasswordShowsInvalidLogin()
-        Assert.DoesNotContain("Item_Query.aspx", SignOn("guess"))
+        Assert.DoesNotContain("Item_Query.aspx", User.SignOn("guess"))
         Assert.Equal({"Invalid Login/Password"}, User.Alerts())
     End Sub
 
     <Fact>
     Public Sub SignOutRecordsIt()
-        SignOn("secret")
+        User.SignOn("secret")
         Assert.DoesNotContain("Item_Query.aspx", User.PostBack("Home.aspx", "btnSignOut"))
         Assert.Equal("1", Sql("SELECT COUNT(*) FROM users WHERE user_id = 'TUSER' AND last_logout IS NOT NULL"))
     End Sub

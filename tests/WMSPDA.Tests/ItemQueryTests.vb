@@ -15,7 +15,7 @@ Public Class ItemQueryTests
             "INSERT INTO sales_orders VALUES ('TSO1', 'TCL', 'CUST1', NOW(), 'OPEN'), ('TSO2', 'TCL', 'CUST2', NOW() - INTERVAL 40 DAY, 'CLOSED');" &
             "INSERT INTO sales_order_lines VALUES ('TSO1', 'TBOLT', 5), ('TSO2', 'TBOLT', 3), ('TSO2', 'TNUT', 1);")
         User.Open("Home.aspx")
-        User.PostBack("Home.aspx", "btnSignOn", values:=New Dictionary(Of String, String) From {{"txtUser", "TUSER"}, {"txtPassword", "secret"}})
+        User.SignOn("secret")
         User.Open("Item_Query.aspx")
     End Sub
 
