@@ -668,14 +668,14 @@ Public Class Item_Query
         lblStartDateFormat.Text = "( " & gDate_Format & " )"
         lblEndDateFormat.Text = "( " & gDate_Format & " )"
 
-        'Stop any processing if the screen postback has occurred.
-        If IsPostBack Then Exit Sub
-
-        ' Rights are checked only on the first load; postbacks skip this. Server.Transfer ends the
-        ' current page, so nothing below runs for a refused user.
+        ' Rights are checked on every request, postbacks included. Server.Transfer ends the
+        ' current page, so no handler runs for a refused user.
         If UserAccount.User.AccessGranted = False Then
             Server.Transfer(HomePage)
         End If
+
+        'Stop any processing if the screen postback has occurred.
+        If IsPostBack Then Exit Sub
 
         ' No caching, so going back to the screen reloads it from the server.
         Response.Cache.SetCacheability(HttpCacheability.NoCache)

@@ -42,6 +42,12 @@ Public Class ItemQueryTests
             Assert.Contains("id=""lblCompany""", stranger.Open("Item_Query.aspx"))
             Assert.DoesNotContain("txtClient", stranger.Page)
         Next
+        Dim signedOut As String = User.Page
+        User.Open("Home.aspx")
+        User.PostBack("Home.aspx", "btnSignOut")
+        User.Page = signedOut
+        Assert.Contains("id=""lblCompany""", Choose("txtClient", "TCL"))
+        Assert.DoesNotContain("Test Client Ltd", User.Page)
     End Sub
 
     <Fact>
