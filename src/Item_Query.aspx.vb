@@ -420,31 +420,32 @@ Public Class Item_Query
         'Create the resultset table.
         rsHelp = Create_HelpTable(arrHeader)
 
-        'Convert the dates from the US date format to the ISO format.
-        sStartDate = Convert_To_ISO_Date(txtStart4.Value)
-        sEndDate = Convert_To_ISO_Date(txtEnd4.Value)
-
-        ' The message is built before the time is appended, so it shows the dates as the user
-        ' entered them.
-        sMessage = "No record matching search criteria found for " & vbCrLf & _
-                    "   1. Item       : " & txtItem.Text & vbCrLf & _
-                    "   2. Start Date : " & sStartDate & vbCrLf _
-                    & "   3. End Date   : " & sEndDate & vbCrLf & vbCrLf & _
-                    "Try again with a different date range."
-
-        ' This widens the end date to its last second, so orders on the end day itself are
-        ' included: D becomes "D 23:59:59". An empty end date is passed as empty.
-        If sEndDate.Length > 0 Then sEndDate &= " 23:59:59"
-
-        arrParms = New sp_Parms() {New sp_Parms(txtClient.Text, 30), New sp_Parms(txtItem.Text, 30), _
-                                   New sp_Parms(sStartDate, 30), New sp_Parms(sEndDate, 30), New sp_Parms("", 30)}
-
-        'Clear any existing resultset.
-        grdData4.DataSource = Nothing
-        grdData4.SelectedIndex = -1
-        grdData4.DataBind()
-
+        ' A date that does not follow gDate_Format fails here and is reported below.
         Try
+
+            'Convert the dates from the US date format to the ISO format.
+            sStartDate = Convert_To_ISO_Date(txtStart4.Value)
+            sEndDate = Convert_To_ISO_Date(txtEnd4.Value)
+
+            ' The message is built before the time is appended, so it shows the dates as the user
+            ' entered them.
+            sMessage = "No record matching search criteria found for " & vbCrLf & _
+                        "   1. Item       : " & txtItem.Text & vbCrLf & _
+                        "   2. Start Date : " & sStartDate & vbCrLf _
+                        & "   3. End Date   : " & sEndDate & vbCrLf & vbCrLf & _
+                        "Try again with a different date range."
+
+            ' This widens the end date to its last second, so orders on the end day itself are
+            ' included: D becomes "D 23:59:59". An empty end date is passed as empty.
+            If sEndDate.Length > 0 Then sEndDate &= " 23:59:59"
+
+            arrParms = New sp_Parms() {New sp_Parms(txtClient.Text, 30), New sp_Parms(txtItem.Text, 30), _
+                                       New sp_Parms(sStartDate, 30), New sp_Parms(sEndDate, 30), New sp_Parms("", 30)}
+
+            'Clear any existing resultset.
+            grdData4.DataSource = Nothing
+            grdData4.SelectedIndex = -1
+            grdData4.DataBind()
 
             'Retrieve the sales orders of the requested item within the date range.
             rsTemp = DBQuery(cnDB, "rpt_item_salesorder ", arrParms, CommandType.StoredProcedure)
@@ -481,7 +482,8 @@ Public Class Item_Query
 
         Catch err As Exception
 
-            'Error encountered during data retrieval. Do nothing.
+            'Error encountered during data retrieval. Inform the user.
+            Msgbox(Me, Nothing, err.Message)
         Finally
             ' The connection is closed here whether or not the query threw.
             If Not cnDB Is Nothing Then

@@ -89,6 +89,9 @@ Public Class ItemQueryTests
         Assert.Equal({"Sales Order|Customer|Status"}, User.Rows("grdData4"))
         Assert.StartsWith("No record matching search criteria found for", User.Alerts().Single())
         Assert.Contains("2. Start Date : 2001-1-1", User.Alerts().Single())
+        User.PostBack("Item_Query.aspx", "btnFind", values:=New Dictionary(Of String, String) From {{"txtStart4", "2001-01"}})
+        Assert.Equal({"Sales Order|Customer|Status"}, User.Rows("grdData4"))
+        Assert.DoesNotContain("No record", User.Alerts().Single())
     End Sub
 
     <Fact>
