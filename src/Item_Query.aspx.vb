@@ -67,7 +67,7 @@ Public Class Item_Query
         sOption = Tabs.ActiveTab.HeaderText.ToLower
 
         Select Case sOption
-            Case "stock details"
+            Case "stock status"
                 arrParms = New Object() {txtClient.Text, txtItem.Text, ""}
 
             Case "sales orders"
