@@ -174,13 +174,14 @@ Public Class Login
 
         dbComm = DBQuery(dbCnn, "rf3_check_user_password ", dbcmd, CommandType.StoredProcedure) '.so_rf3_check_user_password()
         If dbComm Is Nothing Then
+            dbCnn.Close()
+            dbCnn.Dispose()
             Exit Function
         End If
         If dbComm.HasRows Then
             dbComm.Read()
             sError = FieldToInteger(dbComm("sqlstatus"))
             cls_Msg = FieldToString(dbComm("sqlmsg"))
-            If sError > SQL_OK Then : sError = SQL_Success : End If
             If sError >= SQL_OK Then
                 User.UserID = sUser
                 User.UserPswd = Encrypt(sPswd, False)
@@ -199,6 +200,10 @@ Public Class Login
             User.AccessGranted = False
         End If
         dbComm.Close()
+        If Not dbCnn Is Nothing Then
+            dbCnn.Close()
+            dbCnn.Dispose()
+        End If
         'Check if it is the first time application
         If sError = SQL_Defaults Then : SetUp_Administrators(sUser, sPswd) : End If
 
@@ -216,10 +221,6 @@ Public Class Login
                 cls_Msg = Replace(cls_Msg, Chr(34), "")
                 Throw New System.Configuration.ConfigurationErrorsException(cls_Msg)
             End If
-        End If
-        If Not dbCnn Is Nothing Then
-            dbCnn.Close()
-            dbCnn.Dispose()
         End If
         Return User.AccessGranted
     End Function

@@ -41,11 +41,14 @@ Public Class LoginTests
 
     <Fact>
     Public Sub WrongPasswordThrowsAndCountsTheAttempt()
+        Dim connections As String = "SELECT COUNT(*) FROM information_schema.processlist WHERE user = 'wms_login'"
+        Dim openBefore As String = Sql(connections)
         Dim account As New UserProfile.Login
         Dim refused = Assert.Throws(Of ConfigurationErrorsException)(Function() account.SignOn("TUSER", "guess"))
         Assert.Equal("Invalid Login/Password", refused.Message)
         Assert.Equal(1, account.Attempts)
         Assert.False(account.User.AccessGranted)
+        Assert.Equal(openBefore, Sql(connections))
     End Sub
 
     <Fact>
