@@ -315,8 +315,8 @@ Public Class Login
         Dim bkUsr As String = String.Format("{0}_BKP", sUser.Trim)
         Dim bkPwd As String = "".ToString()
 
-        'Change server/database password with AppsTitle/password
-        bkPwd = cpt.Encrypt(AppsTitle, "password".ToString)
+        'Change server/database password with the server default password, encrypted under ProductName
+        bkPwd = System.Configuration.ConfigurationManager.AppSettings("Server Default PWD")
         cnn = DBConnection(System.Configuration.ConfigurationManager.AppSettings("Database UID"), bkPwd)
         Dim dbCnn As OdbcConnection = OpenConnection(cnn)
         Try
