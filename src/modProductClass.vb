@@ -46,8 +46,8 @@ Public Class modProductClass
 
     ''' <summary>
     ''' Holds the message from the last procedure that returned one. Only ItemUOM2LevelUpdate,
-    ''' ItemCodeDelete and ItemCodeUpdate write it. PreferredLocationUpdate shows its own message
-    ''' and leaves this value unchanged.
+    ''' ItemCodeDelete and ItemCodeUpdate write it, empty until the procedure answers.
+    ''' PreferredLocationUpdate shows its own message and leaves this value unchanged.
     ''' </summary>
     Public Property SQLmsg_Selected As String
         Get
@@ -58,9 +58,8 @@ Public Class modProductClass
         End Set
     End Property
     ''' <summary>
-    ''' No method clears this before its call. If a procedure returns no row, the status from an
-    ''' earlier call is still here, so read it straight after the call it belongs to.
-    ''' PreferredLocationUpdate is different: it stores 0 when no reader comes back.
+    ''' Each update method sets this to -1 before its call, so a call that fails or whose procedure
+    ''' returns no row reads -1 here.
     ''' </summary>
     Public Property SQLstatus_Selected As Long
         Get
@@ -908,6 +907,8 @@ Public Class modProductClass
         Dim cn As OdbcConnection
         cn = OpenConnection(Connect)
         SQLstatus = -1
+        ' A call that fails before the procedure answers reports -1, not an earlier call's result.
+        cls_SQLstatus = SQLstatus : cls_SQLmsg = "".ToString
         Dim dread As OdbcDataReader = Nothing
         Try
             ' The five measurement and quantity strings are sent as Numeric parameters. The order
@@ -925,8 +926,8 @@ Public Class modProductClass
             dread = DBQuery(cn, "product_uom_2_level_update ", sqlParms, CommandType.StoredProcedure)
             If dread IsNot Nothing Then
                 ' The return value of Read is not checked. If the procedure returns no row,
-                ' reading sqlstatus throws and the Catch shows the error. SQLstatus_Selected and
-                ' SQLmsg_Selected then keep their earlier values.
+                ' reading sqlstatus throws and the Catch shows the error. SQLstatus_Selected then
+                ' stays -1.
                 dread.Read()
                 cls_SQLstatus = FieldToInteger(dread("sqlstatus"))
                 cls_SQLmsg = FieldToString(dread("sqlmsg"))
@@ -954,9 +955,8 @@ Public Class modProductClass
     ''' </summary>
     Public Sub PreferredLocationUpdate(ByVal Warehouse As String, ByVal iRow As Long, ByVal Location As String,
                                        ByVal Connect As String, ByVal UserID As String)
-        ' A Long starts at 0. If no reader comes back, 0 is copied to cls_SQLstatus below and the
-        ' call looks successful.
-        Dim SQLstatus As Long
+        ' -1 until the procedure answers, so a call with no reader does not look successful.
+        Dim SQLstatus As Long = -1
 
         Dim cn As OdbcConnection
         cn = OpenConnection(Connect)
@@ -964,6 +964,7 @@ Public Class modProductClass
         Dim SQLmsg As String = "".ToString
         Dim SQLmsg2 As String = "".ToString
         Dim dispmsg As String
+        cls_SQLstatus = SQLstatus
         Try
             ' cls_Client.ToString throws when Client_Selected was never set. The Catch then shows
             ' that error and the procedure is not called.
@@ -1006,8 +1007,7 @@ Public Class modProductClass
             End If
 
         Catch ex As Exception
-            ' If the exception happens before the status is copied, SQLstatus_Selected keeps its
-            ' value from an earlier call.
+            ' If the exception happens before the status is copied, SQLstatus_Selected stays -1.
             Msgbox(Nothing, Nothing, ex.Message)
         Finally
             If dread IsNot Nothing Then
@@ -1033,6 +1033,8 @@ Public Class modProductClass
         Dim cn As OdbcConnection
         cn = OpenConnection(Connect)
         Dim dread As OdbcDataReader = Nothing
+        ' A call that fails before the procedure answers reports -1, not an earlier call's result.
+        cls_SQLstatus = -1 : cls_SQLmsg = "".ToString
 
         Try
             ' A Client_Selected that was never set makes cls_Client.ToString throw. The delete is
@@ -1044,7 +1046,7 @@ Public Class modProductClass
             dread = DBQuery(cn, "delete_product ", sqlParms, CommandType.StoredProcedure)
             If dread IsNot Nothing Then
                 ' Only the first row is read. If no row comes back, reading sqlstatus throws into
-                ' the Catch and the previous status and message remain.
+                ' the Catch and the status stays -1.
                 dread.Read()
                 cls_SQLstatus = FieldToInteger(dread("sqlstatus"))
                 cls_SQLmsg = FieldToString(dread("sqlmsg"))
@@ -1078,6 +1080,8 @@ Public Class modProductClass
         SQLstatus = -1
         Dim dread As OdbcDataReader = Nothing
         Dim SQLmsg As String = "".ToString
+        ' A call that fails before the procedure answers reports -1, not an earlier call's result.
+        cls_SQLstatus = SQLstatus : cls_SQLmsg = SQLmsg
         Try
             ' All 67 values are bound to the procedure's parameters by position. Inserting or
             ' removing one shifts every later value into the wrong parameter, so keep the count
@@ -1152,9 +1156,8 @@ Public Class modProductClass
                                            New sp_Parms(0)}
             dread = DBQuery(cn, "upd_product ", sqlParms, CommandType.StoredProcedure)
             If dread IsNot Nothing Then
-                ' If upd_product returns no row, reading sqlstatus throws into the Catch.
-                ' SQLstatus_Selected and SQLmsg_Selected then still hold the previous call's
-                ' result.
+                ' If upd_product returns no row, reading sqlstatus throws into the Catch and
+                ' SQLstatus_Selected stays -1.
                 dread.Read()
                 cls_SQLstatus = FieldToInteger(dread("sqlstatus"))
                 cls_SQLmsg = FieldToString(dread("sqlmsg"))

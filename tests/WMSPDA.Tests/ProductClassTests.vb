@@ -31,6 +31,9 @@ Public Class ProductClassTests
         Assert.Equal(0, Product.SQLstatus_Selected)
         Assert.Equal("New item" & vbTab & "GRP" & vbTab & "12.500000" & vbTab & "3.141593" & vbTab & "ACME" & vbTab & "TUSER",
                      Sql("SELECT description, product_group, reorder_qty, retail_price, brand, updated_by FROM products WHERE client = 'TCL' AND item_no = 'TNEW'"))
+        Product.ReOrder_Selected = "twelve"
+        Product.ItemCodeUpdate(Connect, "TUSER")
+        Assert.Equal(-1, Product.SQLstatus_Selected)
     End Sub
 
     <Fact>
@@ -38,6 +41,8 @@ Public Class ProductClassTests
         Product.ItemCodeDelete(Connect, "TUSER")
         Assert.Equal(0, Product.SQLstatus_Selected)
         Assert.Equal("0", Sql("SELECT COUNT(*) FROM products WHERE client = 'TCL' AND item_no = 'TITEM'"))
+        Product.ItemCodeDelete(Encrypt("Provider=MSDASQL; DSN=NoSuchDSN; UID=x; PWD=y"), "TUSER")
+        Assert.Equal(-1, Product.SQLstatus_Selected)
         Product.ItemCodeDelete(Connect, "TUSER")
         Assert.Equal(-1, Product.SQLstatus_Selected)
         Assert.Equal("Item not found", Product.SQLmsg_Selected)
@@ -68,6 +73,9 @@ Public Class ProductClassTests
         Assert.Equal(0, Product.SQLstatus_Selected)
         Assert.Equal("CTN" & vbTab & "1.500000" & vbTab & "4.250000" & vbTab & "12.000000" & vbTab & "Y",
                      Sql("SELECT pick_unit, item_height, item_weight, item_qty, uom_2_level FROM products WHERE client = 'TCL' AND item_no = 'TITEM'"))
+        Product.ItemHeight_Selected = "tall"
+        Product.ItemUOM2LevelUpdate(Connect, "TUSER")
+        Assert.Equal(-1, Product.SQLstatus_Selected)
     End Sub
 
     <Fact>
