@@ -347,13 +347,14 @@ Partial Module modPublic
     ''' </summary>
     Public Function Valid_Supplier(ByVal sClient As String, ByVal Supplier As String, _
         ByVal ApprovedOnly As Boolean, ByVal Connect As String) As Boolean
-        Dim cn As Odbc.OdbcConnection = OpenConnection(Connect)
+        Dim cn As Odbc.OdbcConnection
         Dim dr As Odbc.OdbcDataReader
         Dim Valid As Boolean = False
 
         ' Both sClient and Supplier must not be Nothing, because .Length on Nothing throws. An
-        ' empty value returns False without running the query.
+        ' empty value returns False without running the query or opening a connection.
         If sClient.Length = 0 OrElse Supplier.Length = 0 Then Return False
+        cn = OpenConnection(Connect)
         Try
             Dim oParam(2) As sp_Parms
             oParam(0) = New sp_Parms(sClient, 50)

@@ -60,6 +60,7 @@ Partial Module modPublic
         Dim conn As OdbcConnection = OpenConnection(Connect)
         Dim grp As ListBox = New ListBox
         Call Load_UOM(grp, Client, Item, Connect)
+        If conn IsNot Nothing Then conn.Close() : conn.Dispose()
         If UOM.Length > 0 Then
             If grp.Items.FindByValue(UOM) Is Nothing Then
                 Return False
@@ -82,6 +83,7 @@ Partial Module modPublic
         Dim conn As OdbcConnection = OpenConnection(Connect)
         Dim grp As ListBox = New ListBox
         Call Load_UOM(grp, Client, Item, Connect)
+        If conn IsNot Nothing Then conn.Close() : conn.Dispose()
         ' A blank unit passes the membership test. The quantity rules further down still reject a
         ' blank unit that has a positive quantity.
         If WholeUOM.Length > 0 Then

@@ -145,12 +145,13 @@ Partial Module modPublic
     ''' query and returns False.
     ''' </summary>
     Public Function Check_Valid_Client(ByVal Client As String, ByVal Connect As String) As Boolean
-        Dim cnn As OdbcConnection = OpenConnection(Connect)
+        Dim cnn As OdbcConnection
         Dim dtrData As OdbcDataReader
         Dim Result As Boolean = False
         Dim param() As sp_Parms
 
         If Client.Length > 0 Then
+            cnn = OpenConnection(Connect)
             Try
                 param = New sp_Parms(0) {}
                 param(0) = New sp_Parms(Client, 50)
@@ -339,7 +340,7 @@ Partial Module modPublic
     ''' here in code.
     ''' </summary>
     Public Function Check_Warehouse_CheckinStation(ByVal warehouse As String, ByVal station As String, ByVal stationType As String, ByVal Connect As String) As Boolean
-        Dim cnn As OdbcConnection = OpenConnection(Connect)
+        Dim cnn As OdbcConnection
         Dim dtrData As OdbcDataReader
         Dim result As Boolean = False
         Dim param(1) As sp_Parms
@@ -349,6 +350,7 @@ Partial Module modPublic
         ' Both warehouse and station must be non-empty. Otherwise the list stays empty and the
         ' result is False.
         If warehouse.Length > 0 And station.Length > 0 Then
+            cnn = OpenConnection(Connect)
             Try
                 param(0) = New sp_Parms(warehouse.ToString, 50)
                 param(1) = New sp_Parms(stationType.ToString, 50)
@@ -601,13 +603,14 @@ Partial Module modPublic
     ''' result is False.
     ''' </summary>
     Public Function Check_Valid_Customer(ByVal Client As String, ByVal Customer As String, ByVal Connect As String) As Boolean
-        Dim cnn As OdbcConnection = OpenConnection(Connect)
+        Dim cnn As OdbcConnection
         Dim dtrData As OdbcDataReader
         Dim Result As Boolean = False
 
         If Client.Length > 0 And Customer.Length > 0 Then
             Dim param(1) As sp_Parms
 
+            cnn = OpenConnection(Connect)
             Try
                 param(0) = New sp_Parms(Client, 50)
                 param(1) = New sp_Parms(Customer, 50)

@@ -140,15 +140,15 @@ Partial Module modPublic
         ByVal Warehouse As String, ByVal Location As String, _
                             ByVal Connect As String) As Boolean
         Dim MyConnection As OdbcConnection
-        MyConnection = OpenConnection(Connect)
         Dim MyDataReader As OdbcDataReader
         Dim MyParms As sp_Parms()
 
         Valid_Location = False
 
-        ' A blank warehouse or location counts as invalid without calling the procedure. Neither
-        ' argument may be Nothing.
+        ' A blank warehouse or location counts as invalid without calling the procedure or opening
+        ' a connection. Neither argument may be Nothing.
         If Warehouse.Length = 0 OrElse Location.Length = 0 Then Exit Function
+        MyConnection = OpenConnection(Connect)
 
         Try
             ReDim MyParms(1)
