@@ -245,7 +245,7 @@ Partial Module modPublic
     Private Function clean_msg(ByVal msg As String) As String
         msg = msg.Replace("'", "\'")
         msg = msg.Replace(Convert.ToChar(10), "\n")
-        msg = msg.Replace(Convert.ToChar(13), "\r\n")
+        msg = msg.Replace(Convert.ToChar(13), "\r")
         Return msg
     End Function
 
