@@ -2,6 +2,7 @@
 ''' The stock quantities of one item, as GetStockStatus reads them.
 ''' </summary>
 Public Class Item_Status
+    Public Qty_OnHand As Double
     Public Qty_Allocated As Double
     Public Qty_Available As Double
     Public Qty_Sales As Double

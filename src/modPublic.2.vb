@@ -448,7 +448,7 @@ Partial Module modPublic
         Dim sValue As String
         Dim Connection2 As OdbcConnection = OpenConnection(Connect)
 
-        sValue = "".ToString
+        sValue = CStr(vDefaultValue)
         Dim dtrToDo As OdbcDataReader
 
         Try
@@ -458,7 +458,7 @@ Partial Module modPublic
 
             If dtrToDo IsNot Nothing Then
 
-                ' No row, or any error, returns an empty string.
+                ' No row, or any error, returns vDefaultValue.
                 If dtrToDo.HasRows Then
 
                     dtrToDo.Read()

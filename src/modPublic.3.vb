@@ -444,6 +444,7 @@ Partial Module modPublic
                 cn.Dispose()
             End If
         End Try
+        Return lstCtrl.Items.Count > 0
     End Function '/* Call By ASPX */
 
     ''' <summary>

@@ -79,7 +79,7 @@ Partial Module modPublic
                 ' Only the first row is read. Any further rows the procedure returns are ignored.
                 If dtrData.HasRows Then
                     dtrData.Read()
-                    StockStatus.Qty_Allocated = FieldToNumber(dtrData.Item("qoh"))
+                    StockStatus.Qty_OnHand = FieldToNumber(dtrData.Item("qoh"))
                     StockStatus.Qty_Available = FieldToNumber(dtrData.Item("qty_avail"))
                     StockStatus.Qty_Sales = FieldToNumber(dtrData.Item("qty_sales"))
                     StockStatus.Qty_OnOrder = FieldToNumber(dtrData.Item("qoo"))

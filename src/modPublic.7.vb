@@ -254,7 +254,7 @@ Partial Module modPublic
                         ' column is headed "Qty", so anything reading it back from ghelpTable gets
                         ' the remainder.
                         ldr(3) = CStr(FieldToNumber(reader("qty")) - FieldToNumber(reader("qty_received")))
-                        ldr(4) = FieldToDate(reader("grade"))
+                        ldr(4) = FieldToString(reader("grade"))
                         ldr(5) = FieldToString(reader("lot"))
                         ldr(6) = FieldToString(reader("batch"))
                         ldr(7) = FieldToDate(reader("expiry_date"))

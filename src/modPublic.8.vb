@@ -95,7 +95,7 @@ Partial Module modPublic
                         rowNew(0) = FieldToString(objDR("userid"))
                         rowNew(1) = FieldToString(objDR("username"))
                         rowNew(2) = FieldToString(objDR("user_group"))
-                        rowNew(3) = FieldToDate(objDR("language"))
+                        rowNew(3) = FieldToString(objDR("language"))
                         rowNew(4) = FieldToString(objDR("warehouse"))
                         rs.Rows.Add(rowNew)
                     End While
@@ -144,7 +144,7 @@ Partial Module modPublic
                         rowNew(0) = FieldToString(objDR("user_group"))
                         rowNew(1) = FieldToString(objDR("group_name"))
                         rowNew(2) = FieldToString(objDR("access_level"))
-                        rowNew(3) = FieldToDate(objDR("max_task"))
+                        rowNew(3) = FieldToString(objDR("max_task"))
                         rowNew(4) = FieldToString(objDR("warehouse"))
                         rs.Rows.Add(rowNew)
                     End While

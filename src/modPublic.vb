@@ -84,10 +84,8 @@ Partial Module modPublic
 
         'trim out group separator, if any
         'and set decimal point (reg and intl use same decimal point - comma)
-        sValue = sValue
+        sValue = Replace(sValue, gDigitGrouping, "")
         If gDecimalSymbol <> "." Then
-            'remove thousands separator
-            sValue = Replace(sValue, gDigitGrouping, "")
             ' Grouping must be stripped before the decimal symbol becomes "."; in the other order,
             ' a "." grouping symbol would erase the new decimal point too. With decimal "," and
             ' grouping ".", "1.234,5" becomes "1234,5", then "1234.5", giving 1234.5.
@@ -232,10 +230,10 @@ Partial Module modPublic
             Source = EventLog.LogNameFromSourceName(Apps_Name, ".")
         End If
 
-        ' Source and log are both set on the instance, so WriteEntry targets the Activity log
-        ' under the Apps_Name source.
+        ' Source and log are both set on the instance, so WriteEntry targets the log that the
+        ' Apps_Name source is registered to.
         myLog.Source = Apps_Name
-        myLog.Log = Activity
+        myLog.Log = Source
         ''' ======================================================
 
         message = msgType & " [" & sUser & "]" & vbCrLf & msg
@@ -368,7 +366,7 @@ Partial Module modPublic
                     If dbCommand.HasRows Then
                         dbCommand.Read()
 
-                        sReturn = FieldToString(dbCommand("userid"))
+                        ctlBox.Items.Add(FieldToString(dbCommand("userid")))
                     End If
 
                     dbCommand.Close()
