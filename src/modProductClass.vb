@@ -908,7 +908,7 @@ Public Class modProductClass
         cn = OpenConnection(Connect)
         SQLstatus = -1
         ' A call that fails before the procedure answers reports -1, not an earlier call's result.
-        cls_SQLstatus = SQLstatus : cls_SQLmsg = "".ToString
+        cls_SQLstatus = -1 : cls_SQLmsg = "".ToString
         Dim dread As OdbcDataReader = Nothing
         Try
             ' The five measurement and quantity strings are sent as Numeric parameters. The order
@@ -1081,7 +1081,7 @@ Public Class modProductClass
         Dim dread As OdbcDataReader = Nothing
         Dim SQLmsg As String = "".ToString
         ' A call that fails before the procedure answers reports -1, not an earlier call's result.
-        cls_SQLstatus = SQLstatus : cls_SQLmsg = SQLmsg
+        cls_SQLstatus = -1 : cls_SQLmsg = "".ToString
         Try
             ' All 67 values are bound to the procedure's parameters by position. Inserting or
             ' removing one shifts every later value into the wrong parameter, so keep the count
