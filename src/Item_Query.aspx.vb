@@ -63,7 +63,7 @@ Public Class Item_Query
         Dim arrParms(), arrSub() As Object
         Dim sFrom, sThru As Date
 
-        sTitle = "".ToString
+        sTitle = ""
         sOption = Tabs.ActiveTab.HeaderText.ToLower
 
         Select Case sOption
@@ -103,14 +103,14 @@ Public Class Item_Query
         'Clear the searh criteria if no item is selected.
         If txtItem.Text = "" Then
 
-            txtClient.Text = "".ToString
-            lblClient.Value = "".ToString
+            txtClient.Text = ""
+            lblClient.Value = ""
             txtItem.Items.Clear()
             txtItemDes.Items.Clear()
         End If
 
-        txtItem.Text = "".ToString
-        txtItemDes.Text = "".ToString
+        txtItem.Text = ""
+        txtItemDes.Text = ""
         calDate.Visible = False
 
         'Clear any existing resultset.
@@ -177,7 +177,7 @@ Public Class Item_Query
     Private Sub btnStart4_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnStart4.ServerClick
 
         'Display the calendar at the location of the cursor.
-        Session("Selection") = "Start Date selection".ToString
+        Session("Selection") = "Start Date selection"
 
         ' The box is placed at a fixed spot on the page, not at the click.
         bxHelp.Style("left") = "2.5%"
@@ -195,7 +195,7 @@ Public Class Item_Query
     Private Sub btnEnd4_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnEnd4.ServerClick
 
         'Display the calendar at the location of the cursor.
-        Session("Selection") = "End Date selection".ToString
+        Session("Selection") = "End Date selection"
 
         bxHelp.Style("left") = "2.5%"
         bxHelp.Style("top") = "15%"
@@ -266,7 +266,7 @@ Public Class Item_Query
     Private Sub btnhlpSelect_ServerClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnhlpSelect.ServerClick
         Dim sText As String
 
-        sText = "".ToString
+        sText = ""
 
         'Is there a valid selection?
         If Not Session("Selection") Is Nothing Then
@@ -372,7 +372,7 @@ Public Class Item_Query
 
         'Extract the selected sub-option for the serial number history inquiry.
         sOption = calDate.ToolTip.ToLower.Trim
-        Serial_Option = "".ToString
+        Serial_Option = ""
 
         Select Case sOption
 

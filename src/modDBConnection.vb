@@ -19,14 +19,14 @@ Module modDBConnection
             ' DBNull or anything that is not a date gives an empty string.
             Return CDate(Field).ToString(gDate_Format)
         Catch ex As Exception
-            Return "".ToString
+            Return ""
         End Try
     End Function
     Function FieldToDateTime(ByVal Field As Object) As String
         Try
             Return CDate(Field).ToString("g")
         Catch ex As Exception
-            Return "".ToString
+            Return ""
         End Try
     End Function
     Function FieldToNumber(ByVal Field As Object) As Double
@@ -57,7 +57,7 @@ Module modDBConnection
         Try
             Return CStr(Field)
         Catch ex As Exception
-            Return "".ToString
+            Return ""
         End Try
     End Function
     Public Class sp_Parms
@@ -107,9 +107,9 @@ Module modDBConnection
         Public Sub New(ByVal Value As Boolean)
             If Value Then
                 ' Booleans are sent as "Y" or "N", the same convention FieldToBoolean reads back.
-                strValue = "Y".ToString
+                strValue = "Y"
             Else
-                strValue = "N".ToString
+                strValue = "N"
             End If
             iLen = 30
             objType = OdbcType.NVarChar
@@ -130,7 +130,7 @@ Module modDBConnection
             If Value.Length = 0 Then
                 strValue = DBNull.Value
             Else
-                strValue = CStr(Value).ToString
+                strValue = Value
             End If
             iLen = Len
             objType = OdbcType.NVarChar
@@ -140,7 +140,7 @@ Module modDBConnection
             If Value.Length = 0 Then
                 strValue = DBNull.Value
             Else
-                strValue = CStr(Value).ToString
+                strValue = Value
             End If
             iLen = Len
             objType = Type
@@ -213,7 +213,7 @@ Module modDBConnection
         Dim sqlParam As OdbcCommand = New OdbcCommand
         Dim sqlParamOut As OdbcParameter
         Dim sqlParamCol As OdbcParameterCollection = sqlParam.Parameters
-        Dim ParmMarker As String = "".ToString
+        Dim ParmMarker As String = ""
         ' Returns Nothing when the connection is not open or the call fails, so callers must test
         ' for Nothing before reading.
         If oConnect.State <> ConnectionState.Open Then Return Nothing

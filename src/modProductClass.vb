@@ -908,7 +908,7 @@ Public Class modProductClass
         cn = OpenConnection(Connect)
         SQLstatus = -1
         ' A call that fails before the procedure answers reports -1, not an earlier call's result.
-        cls_SQLstatus = -1 : cls_SQLmsg = "".ToString
+        cls_SQLstatus = -1 : cls_SQLmsg = ""
         Dim dread As OdbcDataReader = Nothing
         Try
             ' The five measurement and quantity strings are sent as Numeric parameters. The order
@@ -961,8 +961,8 @@ Public Class modProductClass
         Dim cn As OdbcConnection
         cn = OpenConnection(Connect)
         Dim dread As OdbcDataReader = Nothing
-        Dim SQLmsg As String = "".ToString
-        Dim SQLmsg2 As String = "".ToString
+        Dim SQLmsg As String = ""
+        Dim SQLmsg2 As String = ""
         Dim dispmsg As String
         cls_SQLstatus = SQLstatus
         Try
@@ -1034,7 +1034,7 @@ Public Class modProductClass
         cn = OpenConnection(Connect)
         Dim dread As OdbcDataReader = Nothing
         ' A call that fails before the procedure answers reports -1, not an earlier call's result.
-        cls_SQLstatus = -1 : cls_SQLmsg = "".ToString
+        cls_SQLstatus = -1 : cls_SQLmsg = ""
 
         Try
             ' A Client_Selected that was never set makes cls_Client.ToString throw. The delete is
@@ -1079,9 +1079,9 @@ Public Class modProductClass
         cn = OpenConnection(Connect)
         SQLstatus = -1
         Dim dread As OdbcDataReader = Nothing
-        Dim SQLmsg As String = "".ToString
+        Dim SQLmsg As String = ""
         ' A call that fails before the procedure answers reports -1, not an earlier call's result.
-        cls_SQLstatus = -1 : cls_SQLmsg = "".ToString
+        cls_SQLstatus = -1 : cls_SQLmsg = ""
         Try
             ' All 67 values are bound to the procedure's parameters by position. Inserting or
             ' removing one shifts every later value into the wrong parameter, so keep the count

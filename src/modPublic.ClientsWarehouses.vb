@@ -113,7 +113,7 @@ Partial Module modPublic
     Public Function Read_Client_Attribute(ByVal sAttribute As String, ByVal sClient As String, ByVal Connect As String) As String
         Dim cnn As OdbcConnection = OpenConnection(Connect)
         Dim dtrData As OdbcDataReader
-        Dim Result As String = "".ToString
+        Dim Result As String = ""
         Dim param() As sp_Parms
         Try
             param = New sp_Parms(0) {}
@@ -208,7 +208,7 @@ Partial Module modPublic
     Public Function Read_Customer_Attribute(ByVal sAttribute As String, ByVal sClient As String, ByVal sCustomer As String, ByVal Connect As String) As String
         Dim cnn As OdbcConnection = OpenConnection(Connect)
         Dim dtrData As OdbcDataReader
-        Dim Result As String = "".ToString
+        Dim Result As String = ""
         Dim param(1) As sp_Parms
 
         Try
@@ -239,7 +239,7 @@ Partial Module modPublic
     Public Function Read_CustomerName(ByVal sAttribute As String, ByVal sClient As String, ByVal sCustomername As String, ByVal Connect As String) As String
         Dim cnn As OdbcConnection = OpenConnection(Connect)
         Dim dtrData As OdbcDataReader
-        Dim Result As String = "".ToString
+        Dim Result As String = ""
         Dim sqlstr As String
         Dim Command As OdbcCommand
 
@@ -275,7 +275,7 @@ Partial Module modPublic
     Public Function Read_CustomerName_attribute(ByVal sAttribute As String, ByVal sClient As String, ByVal sCustomer As String, ByVal Connect As String) As String
         Dim cnn As OdbcConnection = OpenConnection(Connect)
         Dim dtrData As OdbcDataReader
-        Dim Result As String = "".ToString
+        Dim Result As String = ""
         Dim param(1) As sp_Parms
 
         Try
@@ -502,7 +502,7 @@ Partial Module modPublic
     Public Function Get_Station_Warehouse(ByVal Station As String, ByVal StationType As String, ByVal Connect As String) As String
         Dim cnn As OdbcConnection = OpenConnection(Connect)
         Dim dtrData As OdbcDataReader
-        Dim Result As String = "".ToString
+        Dim Result As String = ""
         Dim param() As sp_Parms
 
         Try
@@ -648,7 +648,7 @@ Partial Module modPublic
             param(0) = New sp_Parms(Whse, 50)
             ' The middle parameter is the station slot. Keep all three in this order: warehouse,
             ' station, type.
-            param(1) = New sp_Parms(("").ToString, 50)
+            param(1) = New sp_Parms("", 50)
             param(2) = New sp_Parms(StationType, 50)
             ' Retrieve all rows
             dtrData = DBQuery(cnn, "get_warehouse_station ", param, CommandType.StoredProcedure)
@@ -683,7 +683,7 @@ Partial Module modPublic
         Try
             param = New sp_Parms(2) {}
             param(0) = New sp_Parms(Whse, 50)
-            param(1) = New sp_Parms(("").ToString, 50)
+            param(1) = New sp_Parms("", 50)
             param(2) = New sp_Parms(StationType, 50)
             ' Retrieve all rows
             dtrData = DBQuery(cnn, "get_warehouse_station ", param, CommandType.StoredProcedure)

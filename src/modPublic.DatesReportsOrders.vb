@@ -17,7 +17,7 @@ Partial Module modPublic
         Dim Connection2 As OdbcConnection = OpenConnection(connect)
         Dim dtrToDo As OdbcDataReader
 
-        StoredValue = "".ToString
+        StoredValue = ""
 
         ' The list is cleared before the query, so a failed call leaves it empty rather than
         ' showing stale values.
@@ -71,7 +71,7 @@ Partial Module modPublic
 
         RetCode = -1
 
-        Session_Error = "".ToString
+        Session_Error = ""
 
         Dim dtrToDo As OdbcDataReader
 
@@ -121,7 +121,7 @@ Partial Module modPublic
 
         RetCode = -1
 
-        Session_Error = "".ToString
+        Session_Error = ""
 
         Dim dtrToDo As OdbcDataReader
 
@@ -171,7 +171,7 @@ Partial Module modPublic
             End If
         End If
 
-        Return "".ToString()
+        Return ""
 
     End Function
 
@@ -337,48 +337,48 @@ Partial Module modPublic
     Function Print_Queue(ByVal RptType As String, ByVal Report As String, ByVal Connect As String) As Boolean
         ' Missing report parameters are sent as empty strings so the stored procedure always
         ' receives the same parameter count.
-        Return Print_Queue(RptType, Report, Connect, "".ToString, "".ToString, "".ToString, "".ToString, "".ToString, "".ToString, "".ToString, "".ToString, "".ToString)
+        Return Print_Queue(RptType, Report, Connect, "", "", "", "", "", "", "", "", "")
     End Function
 
     Function Print_Queue(ByVal RptType As String, ByVal Report As String, ByVal Connect As String, ByVal Parm1 As String) As Boolean
-        Return Print_Queue(RptType, Report, Connect, Parm1, "".ToString, "".ToString, "".ToString, "".ToString, "".ToString, "".ToString, "".ToString, "".ToString)
+        Return Print_Queue(RptType, Report, Connect, Parm1, "", "", "", "", "", "", "", "")
     End Function
 
     Function Print_Queue(ByVal RptType As String, ByVal Report As String, ByVal Connect As String, ByVal Parm1 As String, ByVal Parm2 As String) As Boolean
-        Return Print_Queue(RptType, Report, Connect, Parm1, Parm2, "".ToString, "".ToString, "".ToString, "".ToString, "".ToString, "".ToString, "".ToString)
+        Return Print_Queue(RptType, Report, Connect, Parm1, Parm2, "", "", "", "", "", "", "")
     End Function
 
     Function Print_Queue(ByVal RptType As String, ByVal Report As String, ByVal Connect As String, ByVal Parm1 As String, ByVal Parm2 As String, ByVal Parm3 As String) As Boolean
-        Return Print_Queue(RptType, Report, Connect, Parm1, Parm2, Parm3, "".ToString, "".ToString, "".ToString, "".ToString, "".ToString, "".ToString)
+        Return Print_Queue(RptType, Report, Connect, Parm1, Parm2, Parm3, "", "", "", "", "", "")
     End Function
 
     Function Print_Queue(ByVal RptType As String, ByVal Report As String, ByVal Connect As String, ByVal Parm1 As String, ByVal Parm2 As String, ByVal Parm3 As String, _
         ByVal Parm4 As String) As Boolean
-        Return Print_Queue(RptType, Report, Connect, Parm1, Parm2, Parm3, Parm4, "".ToString, "".ToString, "".ToString, "".ToString, "".ToString)
+        Return Print_Queue(RptType, Report, Connect, Parm1, Parm2, Parm3, Parm4, "", "", "", "", "")
     End Function
 
     Function Print_Queue(ByVal RptType As String, ByVal Report As String, ByVal Connect As String, ByVal Parm1 As String, ByVal Parm2 As String, ByVal Parm3 As String, _
         ByVal Parm4 As String, ByVal Parm5 As String) As Boolean
-        Return Print_Queue(RptType, Report, Connect, Parm1, Parm2, Parm3, Parm4, Parm5, "".ToString, "".ToString, "".ToString, "".ToString)
+        Return Print_Queue(RptType, Report, Connect, Parm1, Parm2, Parm3, Parm4, Parm5, "", "", "", "")
     End Function
 
     Function Print_Queue(ByVal RptType As String, ByVal Report As String, ByVal Connect As String, ByVal Parm1 As String, ByVal Parm2 As String, ByVal Parm3 As String, _
         ByVal Parm4 As String, ByVal Parm5 As String, _
                            ByVal Parm6 As String) As Boolean
-        Return Print_Queue(RptType, Report, Connect, Parm1, Parm2, Parm3, Parm4, Parm5, Parm6, "".ToString, "".ToString, "".ToString)
+        Return Print_Queue(RptType, Report, Connect, Parm1, Parm2, Parm3, Parm4, Parm5, Parm6, "", "", "")
     End Function
 
     Function Print_Queue(ByVal RptType As String, ByVal Report As String, ByVal Connect As String, ByVal Parm1 As String, ByVal Parm2 As String, ByVal Parm3 As String, _
         ByVal Parm4 As String, ByVal Parm5 As String, _
                            ByVal Parm6 As String, ByVal Parm7 As String) As Boolean
-        Return Print_Queue(RptType, Report, Connect, Parm1, Parm2, Parm3, Parm4, Parm5, Parm6, Parm7, "".ToString, "".ToString)
+        Return Print_Queue(RptType, Report, Connect, Parm1, Parm2, Parm3, Parm4, Parm5, Parm6, Parm7, "", "")
     End Function
 
     Function Print_Queue(ByVal RptType As String, ByVal Report As String, ByVal Connect As String, ByVal Parm1 As String, ByVal Parm2 As String, ByVal Parm3 As String, _
         ByVal Parm4 As String, ByVal Parm5 As String, _
                            ByVal Parm6 As String, ByVal Parm7 As String, _
                            ByVal Parm8 As String) As Boolean
-        Return Print_Queue(RptType, Report, Connect, Parm1, Parm2, Parm3, Parm4, Parm5, Parm6, Parm7, Parm8, "".ToString)
+        Return Print_Queue(RptType, Report, Connect, Parm1, Parm2, Parm3, Parm4, Parm5, Parm6, Parm7, Parm8, "")
     End Function
 
     ' =================================================================================
@@ -486,7 +486,7 @@ Partial Module modPublic
         Dim Connection2 As OdbcConnection = OpenConnection(Connect)
         Dim dtrToDo As OdbcDataReader
 
-        sValue = "".ToString
+        sValue = ""
 
         Try
             ' The category is fixed, so only reports filed under it are found by name.
@@ -521,7 +521,7 @@ Partial Module modPublic
         Dim cmdPrm(2) As sp_Parms
         Dim sValue As String
         Dim Connection2 As OdbcConnection = OpenConnection(Connect)
-        sValue = "".ToString
+        sValue = ""
 
         Dim dtrToDo As OdbcDataReader
 
@@ -562,7 +562,7 @@ Partial Module modPublic
         ' The default allows header edits only in DATA ENTRY. It is kept when the call fails or
         ' returns no row. Once a row comes back, the stored control_string replaces it as read, so
         ' its length is not checked here.
-        ControlString = "YNNNNNNNNN".ToString
+        ControlString = "YNNNNNNNNN"
 
         Dim dtrToDo As OdbcDataReader
 
@@ -725,7 +725,7 @@ Partial Module modPublic
 
         RetCode = -1
 
-        Session_Error = "".ToString
+        Session_Error = ""
 
         Dim dtrToDo As OdbcDataReader
 

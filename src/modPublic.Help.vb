@@ -177,7 +177,7 @@ Partial Module modPublic
         Dim ldr As DataRow
         ' Only "D" is translated, to "DATA ENTRY". Any other Status, including a real status name,
         ' is sent as an empty string. The list-box overloads pass other values through unchanged.
-        Dim lstatus As String = IIf(Status = "D", "DATA ENTRY", "".ToString)
+        Dim lstatus As String = IIf(Status = "D", "DATA ENTRY", "")
         Dim ArrParam(3) As sp_Parms
         ArrParam(0) = New sp_Parms(Client, 50)
         ArrParam(1) = New sp_Parms(Order, 50)
@@ -292,16 +292,16 @@ Partial Module modPublic
         Dim ldt As DataTable
         Dim ldr As DataRow
         Dim storedProcedureName As String
-        Dim lstatus As String = IIf(Status = "D", "DATA ENTRY", "".ToString)
-        storedProcedureName = "get_sales_order2 ".ToString
+        Dim lstatus As String = IIf(Status = "D", "DATA ENTRY", "")
+        storedProcedureName = "get_sales_order2 "
         Dim ArrParam(5) As sp_Parms
         ArrParam(0) = New sp_Parms(Client, 50)
         ' The customer argument is sent with 80 where the others use 50.
         ArrParam(1) = New sp_Parms(Customer, 80)
         ArrParam(2) = New sp_Parms(Order, 50)
         ' The fourth and fifth procedure arguments are always empty strings here.
-        ArrParam(3) = New sp_Parms("".ToString, 50)
-        ArrParam(4) = New sp_Parms("".ToString, 50)
+        ArrParam(3) = New sp_Parms("", 50)
+        ArrParam(4) = New sp_Parms("", 50)
         ArrParam(5) = New sp_Parms(lstatus, 50)
         Dim arrHeading() As String = {"Order No", "Status", "Reference No"}
         ldt = Create_HelpTable(arrHeading)
@@ -349,13 +349,13 @@ Partial Module modPublic
         ' Unlike the grid overload, a Status other than "D" is passed through as given rather than
         ' blanked.
         Dim lstatus As String = IIf(Status = "D", "DATA ENTRY", Status)
-        storedProcedureName = "get_sales_order2 ".ToString
+        storedProcedureName = "get_sales_order2 "
         Dim ArrParam(5) As sp_Parms
         ArrParam(0) = New sp_Parms(Client, 50)
         ArrParam(1) = New sp_Parms(Customer, 80)
         ArrParam(2) = New sp_Parms(Order, 50)
-        ArrParam(3) = New sp_Parms("".ToString, 50)
-        ArrParam(4) = New sp_Parms("".ToString, 50)
+        ArrParam(3) = New sp_Parms("", 50)
+        ArrParam(4) = New sp_Parms("", 50)
         ArrParam(5) = New sp_Parms(lstatus, 50)
         ' Cleared before the query, so a failed lookup leaves only the blank entry and no orders
         ' from a previous search.
@@ -387,13 +387,13 @@ Partial Module modPublic
         Dim reader As Odbc.OdbcDataReader
         Dim storedProcedureName As String
         Dim lstatus As String = IIf(Status = "D", "DATA ENTRY", Status)
-        storedProcedureName = "get_sales_order2 ".ToString
+        storedProcedureName = "get_sales_order2 "
         Dim ArrParam(5) As sp_Parms
         ArrParam(0) = New sp_Parms(Client, 50)
         ArrParam(1) = New sp_Parms(Customer, 80)
         ArrParam(2) = New sp_Parms(Order, 50)
-        ArrParam(3) = New sp_Parms("".ToString, 50)
-        ArrParam(4) = New sp_Parms("".ToString, 50)
+        ArrParam(3) = New sp_Parms("", 50)
+        ArrParam(4) = New sp_Parms("", 50)
         ArrParam(5) = New sp_Parms(lstatus, 50)
         lstBox.Items.Clear()
         Try
@@ -426,7 +426,7 @@ Partial Module modPublic
         Dim reader As Odbc.OdbcDataReader
         Dim ldt As DataTable
         Dim ldr As DataRow
-        Dim lstatus As String = IIf(Status = "D", "DATA ENTRY", "".ToString)
+        Dim lstatus As String = IIf(Status = "D", "DATA ENTRY", "")
         Dim ArrParam(2) As sp_Parms
         ArrParam(0) = New sp_Parms(Client, 50)
         ArrParam(1) = New sp_Parms(Order, 50)

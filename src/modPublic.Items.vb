@@ -202,7 +202,7 @@ Partial Module modPublic
             Dim param(11) As sp_Parms
             param(0) = New sp_Parms(User, 50)
             param(1) = New sp_Parms(Client, 50)
-            param(2) = New sp_Parms("".ToString, 50)
+            param(2) = New sp_Parms("", 50)
             param(3) = New sp_Parms(ProdGrp, 50)
             param(4) = New sp_Parms(Category, 50)
             param(5) = New sp_Parms(SubCatg, 50)
@@ -239,7 +239,7 @@ Partial Module modPublic
 
         Dim conn As OdbcConnection = OpenConnection(Connect)
         Dim rst As OdbcDataReader = Nothing
-        Dim sCode As String = "".ToString
+        Dim sCode As String = ""
 
         Try
             ' This looks up the item by its description, not its item number. Attribute must be
@@ -278,7 +278,7 @@ Partial Module modPublic
 
         Dim conn As OdbcConnection = OpenConnection(Connect)
         Dim rst As OdbcDataReader
-        Dim sCode As String = "".ToString
+        Dim sCode As String = ""
 
         Try
             Dim param(1) As sp_Parms
@@ -333,7 +333,7 @@ Partial Module modPublic
 
         Dim conn As OdbcConnection = OpenConnection(Connect)
         Dim rst As OdbcDataReader
-        Dim sCode As String = "".ToString
+        Dim sCode As String = ""
 
         Try
             Dim param(1) As sp_Parms
@@ -413,7 +413,7 @@ Partial Module modPublic
 
         Dim conn As OdbcConnection = OpenConnection(Connect)
         Dim rst As OdbcDataReader
-        Dim sCode As String = "".ToString
+        Dim sCode As String = ""
 
         Try
             Dim param(1) As sp_Parms
@@ -450,7 +450,7 @@ Partial Module modPublic
 
         Dim conn As OdbcConnection = OpenConnection(Connect)
         Dim rst As OdbcDataReader
-        Dim sCode As String = "".ToString
+        Dim sCode As String = ""
 
         Try
             Dim param(1) As sp_Parms
@@ -808,7 +808,7 @@ Partial Module modPublic
 
         Dim conn As OdbcConnection = OpenConnection(Connect)
         Dim rst As OdbcDataReader
-        Dim sCode As String = "".ToString
+        Dim sCode As String = ""
 
         Try
             Dim param(1) As sp_Parms

@@ -252,7 +252,7 @@ Partial Module modPublic
         Dim MyParms As sp_Parms()
         Dim Pallet_No As String
 
-        Pallet_No = "".ToString
+        Pallet_No = ""
 
         Try
             ReDim MyParms(3)
@@ -285,7 +285,7 @@ Partial Module modPublic
         Dim MyParms As sp_Parms()
         Dim Pallet_No As String
 
-        Pallet_No = "".ToString
+        Pallet_No = ""
 
         Try
             ReDim MyParms(1)
@@ -393,7 +393,7 @@ Partial Module modPublic
         ctl.Items.Add("")
 
         Dim MyReader As OdbcDataReader
-        Dim SP_Name As String = "get_matching_product ".ToString
+        Dim SP_Name As String = "get_matching_product "
         ' ToUpper makes the option case-insensitive. Any unmatched option, including an empty one,
         ' falls back to get_matching_product. SearchOption must not be Nothing.
         Select Case SearchOption.ToUpper
@@ -436,7 +436,7 @@ Partial Module modPublic
 
 
         Dim MyReader As OdbcDataReader
-        Dim SP_Name As String = "get_matching_product ".ToString
+        Dim SP_Name As String = "get_matching_product "
         Select Case SearchOption.ToUpper
             Case "D"
                 SP_Name = "get_item_by_description "
@@ -474,7 +474,7 @@ Partial Module modPublic
 
 
         Dim MyReader As OdbcDataReader
-        Dim SP_Name As String = "get_matching_product ".ToString
+        Dim SP_Name As String = "get_matching_product "
         Select Case SearchOption.ToUpper
             Case "D"
                 SP_Name = "get_item_by_description "
@@ -556,7 +556,7 @@ Partial Module modPublic
         ' instead of the previous result.
         grd.DataSource = Nothing : grd.SelectedIndex = -1 : grd.DataBind()
 
-        Dim SP_Name As String = "get_matching_product ".ToString
+        Dim SP_Name As String = "get_matching_product "
         Select Case SearchOption.ToUpper
             Case "D"
                 SP_Name = "get_item_by_description "
@@ -616,7 +616,7 @@ Partial Module modPublic
 
         grd.DataSource = Nothing : grd.SelectedIndex = -1 : grd.DataBind()
 
-        Dim SP_Name As String = "get_matching_product ".ToString
+        Dim SP_Name As String = "get_matching_product "
         Select Case SearchOption.ToUpper
             Case "D"
                 SP_Name = "get_item_by_description "

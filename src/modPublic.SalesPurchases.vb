@@ -260,7 +260,7 @@ Partial Module modPublic
             Dim oParam(2) As sp_Parms
 
             oParam(0) = New sp_Parms(sClient, 50)
-            oParam(1) = New sp_Parms("".ToString, 50)
+            oParam(1) = New sp_Parms("", 50)
             oParam(2) = New sp_Parms(sApproved, 50)
             dr = DBQuery(cn, "get_supplier ", oParam, CommandType.StoredProcedure)
             If dr IsNot Nothing Then
@@ -290,7 +290,7 @@ Partial Module modPublic
             Dim oParam(2) As sp_Parms
 
             oParam(0) = New sp_Parms(sClient, 50)
-            oParam(1) = New sp_Parms("".ToString, 50)
+            oParam(1) = New sp_Parms("", 50)
             oParam(2) = New sp_Parms(sApproved, 50)
             dr = DBQuery(cn, "get_supplier ", oParam, CommandType.StoredProcedure)
             If dr IsNot Nothing Then

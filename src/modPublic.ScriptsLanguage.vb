@@ -354,7 +354,7 @@ Module modWMS
             Pallet = Pallet.Substring(0, Pallet.Length - 1)
             Return Pallet
         Else
-            Return "".ToString
+            Return ""
         End If
     End Function
 

@@ -309,7 +309,7 @@ Partial Module modPublic
         Dim dbCommand As OdbcDataReader
         Dim sReturn As String
 
-        sReturn = "".ToString
+        sReturn = ""
 
         Try
             With dbSQL
@@ -397,7 +397,7 @@ Partial Module modPublic
         Dim dbCommand As OdbcDataReader
         Dim sReturn As String
 
-        sReturn = "".ToString
+        sReturn = ""
 
         Try
             With dbSQL
@@ -588,7 +588,7 @@ Partial Module modPublic
                         ' case-sensitive, so "ab" matches "ABC1" but not "abc1".
                         If sClient = "" Then
                             ctlBox.Items.Add(FieldToString(dbCommand(Field)))
-                        ElseIf sClient.ToString = Left(FieldToString(dbCommand(Field)), Len(sClient.ToString)) Then
+                        ElseIf sClient = Left(FieldToString(dbCommand(Field)), Len(sClient)) Then
                             ctlBox.Items.Add(FieldToString(dbCommand(Field)))
                         End If
 
@@ -889,7 +889,7 @@ Partial Module modPublic
         Dim sReturn As String
 
 
-        sReturn = "".ToString
+        sReturn = ""
 
         ctlBox.Items.Clear()
 

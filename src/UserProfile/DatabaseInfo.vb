@@ -6,12 +6,12 @@ Namespace UserProfile
     ''' as empty strings.
     ''' </summary>
     Public Class DatabaseInfo
-        Public ServerName As String = "".ToString
-        Public Database As String = "".ToString
-        Public DBUser As String = "".ToString
-        Public DBPswd As String = "".ToString
-        Public ChangeDBPswd As String = "NS".ToString
-        Public About As String = "".ToString
+        Public ServerName As String = ""
+        Public Database As String = ""
+        Public DBUser As String = ""
+        Public DBPswd As String = ""
+        Public ChangeDBPswd As String = "NS"
+        Public About As String = ""
         ''' <summary>
         ''' Each instance reads these from AppSettings when it is created. A missing key leaves the
         ''' field Nothing rather than an empty string, so check before joining it into a path.

@@ -12,7 +12,7 @@ Public Class Login
     Private cnn As String = DBConnection(System.Configuration.ConfigurationManager.AppSettings("Login UID"), _
                                     System.Configuration.ConfigurationManager.AppSettings("Login PWD"))
     Private iAttempt As Int32 = 0
-    Private cls_Msg As String = "".ToString
+    Private cls_Msg As String = ""
 
     Public Connection As New DatabaseInfo
     Public User As New UserInfo
@@ -98,8 +98,8 @@ Public Class Login
         Dim dbCnn As OdbcConnection = OpenConnection(cnn)
         Dim dbComm As OdbcDataReader
         Dim sParm(-1) As sp_Parms
-        Dim sVal As String = "".ToString
-        Dim sdesc As String = "".ToString
+        Dim sVal As String = ""
+        Dim sdesc As String = ""
         Try
             dbComm = DBQuery(dbCnn, "about_system ", sParm, CommandType.StoredProcedure) '.so_cfg_about_system
             If dbComm Is Nothing Then : Exit Function : End If
@@ -142,10 +142,10 @@ Public Class Login
         Const SQL_OK = 0, SQL_Success As Integer = 0
         Const SQL_NEED_CHANGE As Integer = 1
 
-        Dim dbProfile As String = "".ToString
-        Dim sPSwdRq As String = "".ToString
+        Dim dbProfile As String = ""
+        Dim sPSwdRq As String = ""
         Dim sError As Integer = -1
-        Dim sMsg As String = "".ToString
+        Dim sMsg As String = ""
         Dim dbCnn As OdbcConnection
         Dim dbComm As OdbcDataReader
         Dim dbcmd As sp_Parms()
@@ -194,8 +194,8 @@ Public Class Login
                 End If
             End If
         Else
-            User.UserID = "".ToString
-            User.UserPswd = "".ToString
+            User.UserID = ""
+            User.UserPswd = ""
             iAttempt += 1
             User.AccessGranted = False
         End If
@@ -285,7 +285,7 @@ Public Class Login
         Dim cnn As OdbcConnection = OpenConnection(Me.cnn)
         Dim dbReader As OdbcDataReader
         Dim sp() As sp_Parms = {}
-        Dim sVal As String = "".ToString
+        Dim sVal As String = ""
         Dim iVal As Int32 = -1
 
         dbReader = DBQuery(cnn, "check_dbo_pswd_change ", sp, CommandType.StoredProcedure) ' .so_check_dbo_pswd_change ()
@@ -305,7 +305,7 @@ Public Class Login
 
     Private Function Check_User_CurrentPswd(ByVal sUser As String, ByVal sPswd As String) As String
         Dim cp As New EncryptLib.Cipher
-        Return "".ToString
+        Return ""
     End Function
     '  Set up application and user administrator and server default password
     '  Before implementing the various system maintenace routines.
@@ -313,7 +313,7 @@ Public Class Login
         Dim cpt As New EncryptLib.Cipher
         Dim KpwdChk As EncryptLib.Cipher.Checksum_Algorithm = EncryptLib.Cipher.Checksum_Algorithm.SHA256
         Dim bkUsr As String = String.Format("{0}_BKP", sUser.Trim)
-        Dim bkPwd As String = "".ToString()
+        Dim bkPwd As String = ""
 
         'Change server/database password with the server default password, encrypted under ProductName
         bkPwd = System.Configuration.ConfigurationManager.AppSettings("Server Default PWD")

@@ -1,22 +1,22 @@
 Imports Microsoft.VisualBasic
 Namespace UserProfile
 Public Class UserInfo
-    Public UserID As String = "".ToString
-    Public UserPswd As String = "".ToString
-    Public UserName As String = "".ToString
-    Public UserGroup As String = "".ToString
-    Public GroupName As String = "".ToString
-    Public DateFormat As String = "".ToString
-    Public UserPrivilege As String = "S".ToString
+    Public UserID As String = ""
+    Public UserPswd As String = ""
+    Public UserName As String = ""
+    Public UserGroup As String = ""
+    Public GroupName As String = ""
+    Public DateFormat As String = ""
+    Public UserPrivilege As String = "S"
     Public UserAccess As AccessLevel = AccessLevel.Guests
-    Public Language As String = "CysaZo".ToString
-    Public Warehouse As String = "".ToString
+    Public Language As String = "CysaZo"
+    Public Warehouse As String = ""
     Public RenewPswd As Boolean = False
     Public AccessGranted As Boolean = False
 End Class
 Public Class LicenseInfo
-    Public Registration_Code As String = "".ToString
-    Public Activation_Code As String = "".ToString
+    Public Registration_Code As String = ""
+    Public Activation_Code As String = ""
     ''' <summary>
     ''' Set to the time each instance is created.
     ''' </summary>
@@ -27,7 +27,7 @@ End Class
 
 Public Class CompanyInfo
     Inherits AddressInfo
-    Public CompanyName As String = "".ToString
+    Public CompanyName As String = ""
     ''' <summary>
     ''' This address is separate from the inherited fields, so filling one leaves the other's
     ''' Address unchanged.
@@ -35,17 +35,17 @@ Public Class CompanyInfo
     Public CompanyAddress As New AddressInfo
 End Class
 Public Class AddressInfo
-    Public Block_No As String = "".ToString
-    Public Street As String = "".ToString
-    Public Unit_No As String = "".ToString
-    Public Building As String = "".ToString
-    Public Zip_Code As String = "".ToString
-    Public Country As String = "".ToString
+    Public Block_No As String = ""
+    Public Street As String = ""
+    Public Unit_No As String = ""
+    Public Building As String = ""
+    Public Zip_Code As String = ""
+    Public Country As String = ""
     Public ReadOnly Property Address() As String
         Get
-            Dim _Address_Line_1 As String = "".ToString
-            Dim _Address_Line_2 As String = "".ToString
-            Dim _Address_Line_3 As String = "".ToString
+            Dim _Address_Line_1 As String = ""
+            Dim _Address_Line_2 As String = ""
+            Dim _Address_Line_3 As String = ""
             ' No field may be Nothing, or its ToString call throws.
             _Address_Line_1 = _Address_Line_1 & Block_No.ToString & " " & Street.ToString
             _Address_Line_2 = _Address_Line_2 & Unit_No.ToString & " " & Building.ToString
