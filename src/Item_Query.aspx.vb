@@ -46,7 +46,6 @@ Public Class Item_Query
     End Sub
 
     Private Sub btnFind_ServerClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFind.ServerClick
-        Dim index As Integer = Tabs.ActiveTabIndex
 
         'Is a item selected?
         If txtItem.Text.Length > 0 Then
@@ -59,7 +58,7 @@ Public Class Item_Query
     End Sub
 
     Private Sub Print_Query_Report()
-        Dim sTitle, sHeader, sOption As String
+        Dim sTitle, sOption As String
         Dim arrParms(), arrSub() As Object
         Dim sFrom, sThru As Date
 
@@ -242,7 +241,6 @@ Public Class Item_Query
     End Sub
 
     Private Sub grdData_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles grdData.PageIndexChanged
-        Dim sOption, sItem, sSerial As String
         Dim pIndex As Integer
 
         pIndex = e.NewPageIndex
@@ -411,7 +409,7 @@ Public Class Item_Query
         Dim arrParms() As sp_Parms
         Dim rsHelp As DataTable
         Dim recHelp As DataRow
-        Dim sStartDate, sEndDate, sResult, sMessage As String
+        Dim sStartDate, sEndDate, sMessage As String
         Dim arrHeader() As String = {"Sales Order", "Customer", "Status"}
 
         'Open the database.

@@ -346,7 +346,6 @@ Partial Module modPublic
     Public Function Load_Task_Operator(ByVal ctlBox As ListBox, ByVal Task As String, ByVal Whse As String, ByVal Client As String, ByVal Connect As String) As Boolean
         Dim dbSQL As OdbcConnection = OpenConnection(Connect)
         Dim dbCommand As OdbcDataReader
-        Dim sReturn As String
 
         ctlBox.Items.Clear()
 

@@ -138,41 +138,38 @@ Public Class Login
     End Function
 
     Public Function SignOn(ByVal sUser As String, ByVal sPswd As String) As Boolean
-        Const SQL_Defaults As Integer = 100
-        Const SQL_OK = 0, SQL_Success As Integer = 0
         Const SQL_NEED_CHANGE As Integer = 1
 
         Dim dbProfile As String = ""
         Dim sPSwdRq As String = ""
-        Dim sError As Integer = -1
+        Dim iStatus As Integer = SQL_Failure
         Dim sMsg As String = ""
         Dim dbCnn As OdbcConnection
         Dim dbComm As OdbcDataReader
-        Dim dbcmd As sp_Parms()
-        Dim Decrpt As EncryptLib.Cipher.Algorithm = Encryption_Algorithm()
-        Dim Cpt As New EncryptLib.Cipher(Decrpt)
-        Dim sPwd As String
+        Dim sp As sp_Parms()
+        Dim Algo As EncryptLib.Cipher.Algorithm = Encryption_Algorithm()
+        Dim Cpt As New EncryptLib.Cipher(Algo)
 
         'Check for the integrity of the password
-        If Decrpt <> EncryptLib.Cipher.Algorithm.des_Cysazo Then
+        If Algo <> EncryptLib.Cipher.Algorithm.des_Cysazo Then
             If Cpt.Check_Password(sUser, sPswd) <> EncryptLib.Cipher.PasswordErrorNum.NoError Then
                 Throw New System.Configuration.ConfigurationErrorsException(Cpt.Pswd_ErrorMsg)
             End If
         End If
-        If Decrpt = EncryptLib.Cipher.Algorithm.MD5_Encryption _
-        Or Decrpt = EncryptLib.Cipher.Algorithm.SHA1_Encryption _
-        Or Decrpt = EncryptLib.Cipher.Algorithm.SHA256_Encryption _
-        Or Decrpt = EncryptLib.Cipher.Algorithm.SHA384_Encryption _
-        Or Decrpt = EncryptLib.Cipher.Algorithm.SHA512_Encryption Then
+        If Algo = EncryptLib.Cipher.Algorithm.MD5_Encryption _
+        Or Algo = EncryptLib.Cipher.Algorithm.SHA1_Encryption _
+        Or Algo = EncryptLib.Cipher.Algorithm.SHA256_Encryption _
+        Or Algo = EncryptLib.Cipher.Algorithm.SHA384_Encryption _
+        Or Algo = EncryptLib.Cipher.Algorithm.SHA512_Encryption Then
             dbProfile = Cpt.ChkSum(sUser.Trim & sPswd.Trim)
         Else : dbProfile = Cpt.Encrypt(sUser, sPswd)
         End If
         dbCnn = OpenConnection(cnn)
         Connection.Database = dbCnn.Database
-        dbcmd = New sp_Parms() {New sp_Parms(sUser, 50), _
+        sp = New sp_Parms() {New sp_Parms(sUser, 50), _
                                 New sp_Parms(dbProfile.ToUpper, 256)}
 
-        dbComm = DBQuery(dbCnn, "rf3_check_user_password ", dbcmd, CommandType.StoredProcedure) '.so_rf3_check_user_password()
+        dbComm = DBQuery(dbCnn, "rf3_check_user_password ", sp, CommandType.StoredProcedure) '.so_rf3_check_user_password()
         If dbComm Is Nothing Then
             dbCnn.Close()
             dbCnn.Dispose()
@@ -180,12 +177,12 @@ Public Class Login
         End If
         If dbComm.HasRows Then
             dbComm.Read()
-            sError = FieldToInteger(dbComm("sqlstatus"))
+            iStatus = FieldToInteger(dbComm("sqlstatus"))
             cls_Msg = FieldToString(dbComm("sqlmsg"))
-            If sError >= SQL_OK Then
+            If iStatus >= SQL_Success Then
                 User.UserID = sUser
                 User.UserPswd = Encrypt(sPswd, False)
-                If sError <> SQL_Defaults Then
+                If iStatus <> SQL_Defaults Then
                     'Authenticated User, read the user setup
                     sPSwdRq = "<DB_PASSWORD>"
                     Connection.DBPswd = Encrypt(sPSwdRq, False)
@@ -205,14 +202,14 @@ Public Class Login
             dbCnn.Dispose()
         End If
         'Check if it is the first time application
-        If sError = SQL_Defaults Then : SetUp_Administrators(sUser, sPswd) : End If
+        If iStatus = SQL_Defaults Then : SetUp_Administrators(sUser, sPswd) : End If
 
         'Preset Connection and User Properties
-        If sError >= 0 Then
+        If iStatus >= SQL_Success Then
             Call Read_User_Defaults(sUser)
             Connection.DBUser = System.Configuration.ConfigurationManager.AppSettings("Database UID")
             Connection.ServerName = System.Configuration.ConfigurationManager.AppSettings("Login DSN")
-            If sError = SQL_NEED_CHANGE Then : User.RenewPswd = True : End If
+            If iStatus = SQL_NEED_CHANGE Then : User.RenewPswd = True : End If
         Else
             User.AccessGranted = False
             If cls_Msg = "" Then
@@ -304,7 +301,6 @@ Public Class Login
     End Function
 
     Private Function Check_User_CurrentPswd(ByVal sUser As String, ByVal sPswd As String) As String
-        Dim cp As New EncryptLib.Cipher
         Return ""
     End Function
     '  Set up application and user administrator and server default password
@@ -333,7 +329,7 @@ Public Class Login
             If Not dbReader Is Nothing Then
                 If dbReader.HasRows Then
                     dbReader.Read()
-                    If FieldToInteger(dbReader("sqlstatus")) = 0 Then
+                    If FieldToInteger(dbReader("sqlstatus")) = SQL_Success Then
                         cls_Msg = String.Concat("CONGRATULATIONS", vbCrLf, vbCrLf, _
                                                 "You have successfully initialised the system.", vbCrLf, _
                                                 "Your ID has been granted FULL ACCESS to the application.", vbCrLf, _
