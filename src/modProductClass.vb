@@ -906,9 +906,9 @@ Public Class modProductClass
         Dim SQLstatus As Integer
         Dim cn As OdbcConnection
         cn = OpenConnection(Connect)
-        SQLstatus = -1
+        SQLstatus = SQL_Failure
         ' A call that fails before the procedure answers reports -1, not an earlier call's result.
-        cls_SQLstatus = -1 : cls_SQLmsg = ""
+        cls_SQLstatus = SQL_Failure : cls_SQLmsg = ""
         Dim dread As OdbcDataReader = Nothing
         Try
             ' The five measurement and quantity strings are sent as Numeric parameters. The order
@@ -956,7 +956,7 @@ Public Class modProductClass
     Public Sub PreferredLocationUpdate(ByVal Warehouse As String, ByVal iRow As Long, ByVal Location As String,
                                        ByVal Connect As String, ByVal UserID As String)
         ' -1 until the procedure answers, so a call with no reader does not look successful.
-        Dim SQLstatus As Long = -1
+        Dim SQLstatus As Long = SQL_Failure
 
         Dim cn As OdbcConnection
         cn = OpenConnection(Connect)
@@ -1034,7 +1034,7 @@ Public Class modProductClass
         cn = OpenConnection(Connect)
         Dim dread As OdbcDataReader = Nothing
         ' A call that fails before the procedure answers reports -1, not an earlier call's result.
-        cls_SQLstatus = -1 : cls_SQLmsg = ""
+        cls_SQLstatus = SQL_Failure : cls_SQLmsg = ""
 
         Try
             ' A Client_Selected that was never set makes cls_Client.ToString throw. The delete is
@@ -1077,11 +1077,11 @@ Public Class modProductClass
         Dim SQLstatus As Integer
         Dim cn As OdbcConnection
         cn = OpenConnection(Connect)
-        SQLstatus = -1
+        SQLstatus = SQL_Failure
         Dim dread As OdbcDataReader = Nothing
         Dim SQLmsg As String = ""
         ' A call that fails before the procedure answers reports -1, not an earlier call's result.
-        cls_SQLstatus = -1 : cls_SQLmsg = ""
+        cls_SQLstatus = SQL_Failure : cls_SQLmsg = ""
         Try
             ' All 67 values are bound to the procedure's parameters by position. Inserting or
             ' removing one shifts every later value into the wrong parameter, so keep the count

@@ -11,13 +11,10 @@ Partial Module modPublic
 
     Sub Load_Parameter2(ByRef ctlBox As System.Web.UI.WebControls.ListBox, ByVal sRef As String, ByVal connect As String, ByVal sCLIENT As String, ByVal sItem As String)
         Dim cmdPrm(2) As sp_Parms
-        Dim StoredValue As String
         ' The connection is opened outside Try, so a failure to open reaches the caller and the
         ' Finally block does not run.
-        Dim Connection2 As OdbcConnection = OpenConnection(connect)
-        Dim dtrToDo As OdbcDataReader
-
-        StoredValue = ""
+        Dim Connection As OdbcConnection = OpenConnection(connect)
+        Dim dtrData As OdbcDataReader
 
         ' The list is cleared before the query, so a failed call leaves it empty rather than
         ' showing stale values.
@@ -31,16 +28,16 @@ Partial Module modPublic
             ' the procedure must return a column named after the requested attribute.
             cmdPrm(2) = New sp_Parms(sRef, 50)
 
-            dtrToDo = DBQuery(Connection2, "web_get_item_attribute ", cmdPrm, CommandType.StoredProcedure)
+            dtrData = DBQuery(Connection, "web_get_item_attribute ", cmdPrm, CommandType.StoredProcedure)
 
-            If dtrToDo IsNot Nothing Then
-                While dtrToDo.Read
+            If dtrData IsNot Nothing Then
+                While dtrData.Read
                     ' Blank attribute values are skipped.
-                    If FieldToString(dtrToDo(sRef)) <> "" Then
-                        ctlBox.Items.Add(FieldToString(dtrToDo(sRef)))
+                    If FieldToString(dtrData(sRef)) <> "" Then
+                        ctlBox.Items.Add(FieldToString(dtrData(sRef)))
                     End If
                 End While
-                dtrToDo.Close()
+                dtrData.Close()
             End If
 
             ' Exit Sub inside Try still runs the Finally block, so the connection is always
@@ -54,9 +51,9 @@ Partial Module modPublic
             ' The list is shown whether the query worked or not, and errors are swallowed.
             ctlBox.Visible = True
 
-            If Connection2 IsNot Nothing Then
-                Connection2.Close()
-                Connection2.Dispose()
+            If Connection IsNot Nothing Then
+                Connection.Close()
+                Connection.Dispose()
             End If
         End Try
 
@@ -66,31 +63,31 @@ Partial Module modPublic
 
         Dim cmdPrm(1) As sp_Parms
         Dim RetCode As Integer
-        Dim Session_Error As String
-        Dim Connection2 As OdbcConnection = OpenConnection(Connect)
+        Dim SQLmsg As String
+        Dim Connection As OdbcConnection = OpenConnection(Connect)
 
-        RetCode = -1
+        RetCode = SQL_Failure
 
-        Session_Error = ""
+        SQLmsg = ""
 
-        Dim dtrToDo As OdbcDataReader
+        Dim dtrData As OdbcDataReader
 
         Try
 
             cmdPrm(0) = New sp_Parms(Attribute, 50)
             cmdPrm(1) = New sp_Parms(sValue, 50)
 
-            dtrToDo = DBQuery(Connection2, "check_valid_attribute ", cmdPrm, CommandType.StoredProcedure)
+            dtrData = DBQuery(Connection, "check_valid_attribute ", cmdPrm, CommandType.StoredProcedure)
 
-            If dtrToDo IsNot Nothing Then
+            If dtrData IsNot Nothing Then
 
-                If dtrToDo.HasRows Then
-                    dtrToDo.Read()
-                    RetCode = FieldToInteger(dtrToDo("sqlstatus"))
-                    Session_Error = FieldToString(dtrToDo("sqlmsg"))
+                If dtrData.HasRows Then
+                    dtrData.Read()
+                    RetCode = FieldToInteger(dtrData("sqlstatus"))
+                    SQLmsg = FieldToString(dtrData("sqlmsg"))
                 End If
 
-                dtrToDo.Close()
+                dtrData.Close()
             End If
 
 
@@ -99,13 +96,13 @@ Partial Module modPublic
             ' missing row leaves RetCode at -1, so the result is False.
             Throw New Exception(ex.Message)
         Finally
-            If Connection2 IsNot Nothing Then
-                Connection2.Close()
-                Connection2.Dispose()
+            If Connection IsNot Nothing Then
+                Connection.Close()
+                Connection.Dispose()
             End If
         End Try
 
-        If RetCode = 0 Then
+        If RetCode = SQL_Success Then
             Return True
         Else
             Return False
@@ -116,45 +113,45 @@ Partial Module modPublic
 
         Dim cmdPrm(2) As sp_Parms
         Dim RetCode As Integer
-        Dim Session_Error As String
-        Dim Connection2 As OdbcConnection = OpenConnection(Connect)
+        Dim SQLmsg As String
+        Dim Connection As OdbcConnection = OpenConnection(Connect)
 
-        RetCode = -1
+        RetCode = SQL_Failure
 
-        Session_Error = ""
+        SQLmsg = ""
 
-        Dim dtrToDo As OdbcDataReader
+        Dim dtrData As OdbcDataReader
 
         Try
             cmdPrm(0) = New sp_Parms(Client, 50)
             cmdPrm(1) = New sp_Parms(Item, 50)
             cmdPrm(2) = New sp_Parms(Owner, 50)
 
-            dtrToDo = DBQuery(Connection2, "check_valid_owner ", cmdPrm, CommandType.StoredProcedure)
+            dtrData = DBQuery(Connection, "check_valid_owner ", cmdPrm, CommandType.StoredProcedure)
 
-            If dtrToDo IsNot Nothing Then
+            If dtrData IsNot Nothing Then
 
                 ' Every returned row is read, and the status of the last row decides the result.
                 ' Errors are swallowed, and with no row the result stays False.
-                While dtrToDo.Read
-                    RetCode = FieldToInteger(dtrToDo("sqlstatus"))
-                    Session_Error = FieldToString(dtrToDo("sqlmsg"))
+                While dtrData.Read
+                    RetCode = FieldToInteger(dtrData("sqlstatus"))
+                    SQLmsg = FieldToString(dtrData("sqlmsg"))
                 End While
 
-                dtrToDo.Close()
+                dtrData.Close()
             End If
 
 
         Catch ex As Exception
 
         Finally
-            If Connection2 IsNot Nothing Then
-                Connection2.Close()
-                Connection2.Dispose()
+            If Connection IsNot Nothing Then
+                Connection.Close()
+                Connection.Dispose()
             End If
         End Try
 
-        If RetCode = 0 Then
+        If RetCode = SQL_Success Then
             Return True
         Else
             Return False
@@ -394,10 +391,10 @@ Partial Module modPublic
         ' with empty strings.
         Dim cmdPrm(10) As sp_Parms
         Dim RetCode As Boolean
-        Dim Connection2 As OdbcConnection = OpenConnection(Connect)
+        Dim Connection As OdbcConnection = OpenConnection(Connect)
 
         RetCode = False
-        Dim dtrToDo As OdbcDataReader
+        Dim dtrData As OdbcDataReader
 
         Try
 
@@ -413,24 +410,24 @@ Partial Module modPublic
             cmdPrm(9) = New sp_Parms(Parm8, 50)
             cmdPrm(10) = New sp_Parms(Parm9, 50)
 
-            dtrToDo = DBQuery(Connection2, "add_to_print_queue ", cmdPrm, CommandType.StoredProcedure)
+            dtrData = DBQuery(Connection, "add_to_print_queue ", cmdPrm, CommandType.StoredProcedure)
 
-            If dtrToDo IsNot Nothing Then
+            If dtrData IsNot Nothing Then
 
                 ' The result of Read is not checked. When the procedure returns no row, reading
                 ' sqlstatus throws, the exception is caught, and False is returned. Every failure
                 ' path ends in False.
-                dtrToDo.Read()
+                dtrData.Read()
 
-                RetCode = FieldToInteger(dtrToDo("sqlstatus")) = 0
-                dtrToDo.Close()
+                RetCode = FieldToInteger(dtrData("sqlstatus")) = SQL_Success
+                dtrData.Close()
             End If
         Catch ex As Exception
 
         Finally
-            If Connection2 IsNot Nothing Then
-                Connection2.Close()
-                Connection2.Dispose()
+            If Connection IsNot Nothing Then
+                Connection.Close()
+                Connection.Dispose()
             End If
         End Try
 
@@ -446,34 +443,34 @@ Partial Module modPublic
     Function Get_SystemConfiguration(ByVal sCode As String, ByVal Connect As String, Optional ByVal vDefaultValue As Object = "") As String
         Dim cmdPrm(0) As sp_Parms
         Dim sValue As String
-        Dim Connection2 As OdbcConnection = OpenConnection(Connect)
+        Dim Connection As OdbcConnection = OpenConnection(Connect)
 
         sValue = CStr(vDefaultValue)
-        Dim dtrToDo As OdbcDataReader
+        Dim dtrData As OdbcDataReader
 
         Try
             cmdPrm(0) = New sp_Parms(sCode, 50)
 
-            dtrToDo = DBQuery(Connection2, "get_system_config ", cmdPrm, CommandType.StoredProcedure)
+            dtrData = DBQuery(Connection, "get_system_config ", cmdPrm, CommandType.StoredProcedure)
 
-            If dtrToDo IsNot Nothing Then
+            If dtrData IsNot Nothing Then
 
                 ' No row, or any error, returns vDefaultValue.
-                If dtrToDo.HasRows Then
+                If dtrData.HasRows Then
 
-                    dtrToDo.Read()
-                    sValue = FieldToString(dtrToDo("cfg_value"))
+                    dtrData.Read()
+                    sValue = FieldToString(dtrData("cfg_value"))
                 End If
 
-                dtrToDo.Close()
+                dtrData.Close()
             End If
 
         Catch ex As Exception
 
         Finally
-            If Connection2 IsNot Nothing Then
-                Connection2.Close()
-                Connection2.Dispose()
+            If Connection IsNot Nothing Then
+                Connection.Close()
+                Connection.Dispose()
             End If
         End Try
 
@@ -483,8 +480,8 @@ Partial Module modPublic
     Function Get_SystemReport(ByVal ReportName As String, ByVal Connect As String) As String
         Dim cmdPrm(1) As sp_Parms
         Dim sValue As String
-        Dim Connection2 As OdbcConnection = OpenConnection(Connect)
-        Dim dtrToDo As OdbcDataReader
+        Dim Connection As OdbcConnection = OpenConnection(Connect)
+        Dim dtrData As OdbcDataReader
 
         sValue = ""
 
@@ -493,23 +490,23 @@ Partial Module modPublic
             cmdPrm(0) = New sp_Parms("SYSTEM REPORTS", 50)
             cmdPrm(1) = New sp_Parms(ReportName, 50)
 
-            dtrToDo = DBQuery(Connection2, "get_menu_report ", cmdPrm, CommandType.StoredProcedure)
+            dtrData = DBQuery(Connection, "get_menu_report ", cmdPrm, CommandType.StoredProcedure)
 
-            If dtrToDo IsNot Nothing Then
+            If dtrData IsNot Nothing Then
 
-                If dtrToDo.HasRows Then
-                    dtrToDo.Read()
-                    sValue = FieldToString(dtrToDo("template_name"))
+                If dtrData.HasRows Then
+                    dtrData.Read()
+                    sValue = FieldToString(dtrData("template_name"))
                 End If
 
-                dtrToDo.Close()
+                dtrData.Close()
             End If
         Catch ex As Exception
 
         Finally
-            If Connection2 IsNot Nothing Then
-                Connection2.Close()
-                Connection2.Dispose()
+            If Connection IsNot Nothing Then
+                Connection.Close()
+                Connection.Dispose()
             End If
         End Try
 
@@ -520,10 +517,10 @@ Partial Module modPublic
 
         Dim cmdPrm(2) As sp_Parms
         Dim sValue As String
-        Dim Connection2 As OdbcConnection = OpenConnection(Connect)
+        Dim Connection As OdbcConnection = OpenConnection(Connect)
         sValue = ""
 
-        Dim dtrToDo As OdbcDataReader
+        Dim dtrData As OdbcDataReader
 
         Try
             cmdPrm(0) = New sp_Parms(sClient, 50)
@@ -531,23 +528,23 @@ Partial Module modPublic
             ' An empty customer is still sent as a parameter.
             cmdPrm(2) = New sp_Parms(sCustomer, 50)
 
-            dtrToDo = DBQuery(Connection2, "report_template_get ", cmdPrm, CommandType.StoredProcedure)
+            dtrData = DBQuery(Connection, "report_template_get ", cmdPrm, CommandType.StoredProcedure)
 
-            If dtrToDo IsNot Nothing Then
+            If dtrData IsNot Nothing Then
 
-                If dtrToDo.HasRows Then
-                    dtrToDo.Read()
-                    sValue = FieldToString(dtrToDo("template_name"))
+                If dtrData.HasRows Then
+                    dtrData.Read()
+                    sValue = FieldToString(dtrData("template_name"))
                 End If
 
-                dtrToDo.Close()
+                dtrData.Close()
             End If
         Catch ex As Exception
 
         Finally
-            If Connection2 IsNot Nothing Then
-                Connection2.Close()
-                Connection2.Dispose()
+            If Connection IsNot Nothing Then
+                Connection.Close()
+                Connection.Dispose()
             End If
         End Try
 
@@ -558,35 +555,35 @@ Partial Module modPublic
     Function Get_Order_Header_Control(ByVal Client As String, ByVal OrderType As String, ByVal Connect As String) As String
         Dim cmdPrm(1) As sp_Parms
         Dim ControlString As String
-        Dim Connection2 As OdbcConnection = OpenConnection(Connect)
+        Dim Connection As OdbcConnection = OpenConnection(Connect)
         ' The default allows header edits only in DATA ENTRY. It is kept when the call fails or
         ' returns no row. Once a row comes back, the stored control_string replaces it as read, so
         ' its length is not checked here.
         ControlString = "YNNNNNNNNN"
 
-        Dim dtrToDo As OdbcDataReader
+        Dim dtrData As OdbcDataReader
 
         Try
             cmdPrm(0) = New sp_Parms(Client, 50)
             cmdPrm(1) = New sp_Parms(OrderType, 50)
 
-            dtrToDo = DBQuery(Connection2, "get_client_control_string ", cmdPrm, CommandType.StoredProcedure)
+            dtrData = DBQuery(Connection, "get_client_control_string ", cmdPrm, CommandType.StoredProcedure)
 
-            If dtrToDo IsNot Nothing Then
+            If dtrData IsNot Nothing Then
 
-                If dtrToDo.HasRows Then
-                    dtrToDo.Read()
-                    ControlString = FieldToString(dtrToDo("control_string"))
+                If dtrData.HasRows Then
+                    dtrData.Read()
+                    ControlString = FieldToString(dtrData("control_string"))
                 End If
 
-                dtrToDo.Close()
+                dtrData.Close()
             End If
         Catch ex As Exception
 
         Finally
-            If Connection2 IsNot Nothing Then
-                Connection2.Close()
-                Connection2.Dispose()
+            If Connection IsNot Nothing Then
+                Connection.Close()
+                Connection.Dispose()
             End If
         End Try
 
@@ -684,32 +681,32 @@ Partial Module modPublic
 
         Dim cmdPrm(0) As sp_Parms
         Dim RetCode As Boolean
-        Dim Connection2 As OdbcConnection = OpenConnection(Connect)
+        Dim Connection As OdbcConnection = OpenConnection(Connect)
 
         RetCode = False
 
-        Dim dtrToDo As OdbcDataReader
+        Dim dtrData As OdbcDataReader
 
         Try
             cmdPrm(0) = New sp_Parms(OrderType, 50)
 
-            dtrToDo = DBQuery(Connection2, "get_order_type ", cmdPrm, CommandType.StoredProcedure)
+            dtrData = DBQuery(Connection, "get_order_type ", cmdPrm, CommandType.StoredProcedure)
 
-            If dtrToDo IsNot Nothing Then
+            If dtrData IsNot Nothing Then
 
                 ' Only the existence of a row matters; no column is read. Errors give False.
-                If dtrToDo.HasRows Then
+                If dtrData.HasRows Then
                     RetCode = True
                 End If
 
-                dtrToDo.Close()
+                dtrData.Close()
             End If
         Catch ex As Exception
 
         Finally
-            If Connection2 IsNot Nothing Then
-                Connection2.Close()
-                Connection2.Dispose()
+            If Connection IsNot Nothing Then
+                Connection.Close()
+                Connection.Dispose()
             End If
         End Try
 
@@ -720,14 +717,14 @@ Partial Module modPublic
     Function Check_OrderGrade(ByVal Client As String, ByVal Customer As String, ByVal Order As String, ByVal Item As String, ByVal Grade As String, ByVal Connect As String) As Boolean
         Dim cmdPrm(4) As sp_Parms
         Dim RetCode As Integer
-        Dim Session_Error As String
-        Dim Connection2 As OdbcConnection = OpenConnection(Connect)
+        Dim SQLmsg As String
+        Dim Connection As OdbcConnection = OpenConnection(Connect)
 
-        RetCode = -1
+        RetCode = SQL_Failure
 
-        Session_Error = ""
+        SQLmsg = ""
 
-        Dim dtrToDo As OdbcDataReader
+        Dim dtrData As OdbcDataReader
 
         Try
             cmdPrm(0) = New sp_Parms(Client, 50)
@@ -736,36 +733,36 @@ Partial Module modPublic
             cmdPrm(3) = New sp_Parms(Item, 50)
             cmdPrm(4) = New sp_Parms(Grade, 50)
 
-            dtrToDo = DBQuery(Connection2, "check_valid_order_grade ", cmdPrm, CommandType.StoredProcedure)
+            dtrData = DBQuery(Connection, "check_valid_order_grade ", cmdPrm, CommandType.StoredProcedure)
 
-            If dtrToDo IsNot Nothing Then
+            If dtrData IsNot Nothing Then
 
-                If dtrToDo.HasRows Then
-                    dtrToDo.Read()
-                    RetCode = FieldToInteger(dtrToDo("sqlstatus"))
-                    Session_Error = FieldToString(dtrToDo("sqlmsg"))
+                If dtrData.HasRows Then
+                    dtrData.Read()
+                    RetCode = FieldToInteger(dtrData("sqlstatus"))
+                    SQLmsg = FieldToString(dtrData("sqlmsg"))
                 End If
 
-                dtrToDo.Close()
+                dtrData.Close()
             End If
         Catch ex As Exception
             ' Only the message is carried on. The original exception type and stack are not.
             Throw New Exception(ex.Message)
         Finally
-            If Connection2 IsNot Nothing Then
-                Connection2.Close()
-                Connection2.Dispose()
+            If Connection IsNot Nothing Then
+                Connection.Close()
+                Connection.Dispose()
             End If
         End Try
 
         ' Unlike Check_Valid_Attribute, three outcomes are kept apart. A status of -1, or no row
         ' at all, throws with sqlmsg as the message; that message is empty when no row came back.
         ' A status of 0 returns True, and any other status returns False.
-        If RetCode = -1 Then
-            Throw New Exception(Session_Error)
+        If RetCode = SQL_Failure Then
+            Throw New Exception(SQLmsg)
         End If
 
-        If RetCode = 0 Then
+        If RetCode = SQL_Success Then
             Return True
         Else
             Return False
