@@ -270,11 +270,11 @@ Partial Module modPublic
                 '--- Obtain sTab Record ---------------------------------------
 
                 With dbCommand
-                    Dim sp_Parms(0) As sp_Parms
+                    Dim param(0) As sp_Parms
 
-                    sp_Parms(0) = New sp_Parms(sGroup, 50)
+                    param(0) = New sp_Parms(sGroup, 50)
 
-                    dbCommand = DBQuery(dbSQL, "rpt_user_group ", sp_Parms, CommandType.StoredProcedure)
+                    dbCommand = DBQuery(dbSQL, "rpt_user_group ", param, CommandType.StoredProcedure)
 
                     If dbCommand IsNot Nothing Then
                         If dbCommand.HasRows Then
@@ -315,11 +315,11 @@ Partial Module modPublic
             With dbSQL
                 '--- Obtain sTab Record ---------------------------------------
 
-                Dim sp_Parms0(0) As sp_Parms
+                Dim param(0) As sp_Parms
 
-                sp_Parms0(0) = New sp_Parms(sLang, 50)
+                param(0) = New sp_Parms(sLang, 50)
 
-                dbCommand = DBQuery(dbSQL, "rpt_language_type ", sp_Parms0, CommandType.StoredProcedure)
+                dbCommand = DBQuery(dbSQL, "rpt_language_type ", param, CommandType.StoredProcedure)
 
                 If dbCommand IsNot Nothing Then
                     If dbCommand.HasRows Then
@@ -353,13 +353,13 @@ Partial Module modPublic
             With dbSQL
                 '--- Obtain sTab Record ---------------------------------------
 
-                Dim sp_Parms0(2) As sp_Parms
+                Dim param(2) As sp_Parms
 
-                sp_Parms0(0) = New sp_Parms(Task.ToUpper, 10)
-                sp_Parms0(1) = New sp_Parms(Whse, 50)
-                sp_Parms0(2) = New sp_Parms(Client, 50)
+                param(0) = New sp_Parms(Task.ToUpper, 10)
+                param(1) = New sp_Parms(Whse, 50)
+                param(2) = New sp_Parms(Client, 50)
 
-                dbCommand = DBQuery(dbSQL, "get_task_operator ", sp_Parms0, CommandType.StoredProcedure)
+                dbCommand = DBQuery(dbSQL, "get_task_operator ", param, CommandType.StoredProcedure)
 
                 If dbCommand IsNot Nothing Then
                     If dbCommand.HasRows Then
@@ -402,11 +402,11 @@ Partial Module modPublic
             With dbSQL
                 '--- Obtain sTab Record ---------------------------------------
 
-                Dim sp_Parms0(0) As sp_Parms
+                Dim param(0) As sp_Parms
 
-                sp_Parms0(0) = New sp_Parms(sKey, 50)
+                param(0) = New sp_Parms(sKey, 50)
 
-                dbCommand = DBQuery(dbSQL, "get_system_config ", sp_Parms0, CommandType.StoredProcedure)
+                dbCommand = DBQuery(dbSQL, "get_system_config ", param, CommandType.StoredProcedure)
 
                 If dbCommand IsNot Nothing Then
                     If dbCommand.HasRows Then
@@ -446,12 +446,12 @@ Partial Module modPublic
             With dbSQL
                 '--- Obtain sTab Record ---------------------------------------
 
-                Dim sp_Parms0(1) As sp_Parms
+                Dim param(1) As sp_Parms
 
-                sp_Parms0(0) = New sp_Parms(Field, 50)
-                sp_Parms0(1) = New sp_Parms(Table, 50)
+                param(0) = New sp_Parms(Field, 50)
+                param(1) = New sp_Parms(Table, 50)
 
-                dbCommand = DBQuery(dbSQL, "get_validation_code ", sp_Parms0, CommandType.StoredProcedure)
+                dbCommand = DBQuery(dbSQL, "get_validation_code ", param, CommandType.StoredProcedure)
 
                 If dbCommand IsNot Nothing Then
                     While (dbCommand.Read())
@@ -485,13 +485,13 @@ Partial Module modPublic
             With dbSQL
                 '--- Obtain sTab Record ---------------------------------------
 
-                Dim sp_Parms0(1) As sp_Parms
+                Dim param(1) As sp_Parms
 
 
-                sp_Parms0(0) = New sp_Parms(Field, 50)
-                sp_Parms0(1) = New sp_Parms(Table, 50)
+                param(0) = New sp_Parms(Field, 50)
+                param(1) = New sp_Parms(Table, 50)
 
-                dbCommand = DBQuery(dbSQL, "get_validation_code ", sp_Parms0, CommandType.StoredProcedure)
+                dbCommand = DBQuery(dbSQL, "get_validation_code ", param, CommandType.StoredProcedure)
 
                 If dbCommand IsNot Nothing Then
 
@@ -528,14 +528,14 @@ Partial Module modPublic
             With dbSQL
                 '--- Obtain sTab Record ---------------------------------------
 
-                Dim sp_Parms0(2) As sp_Parms
+                Dim param(2) As sp_Parms
 
 
-                sp_Parms0(0) = New sp_Parms(Field, 50)
-                sp_Parms0(1) = New sp_Parms(Table, 50)
-                sp_Parms0(2) = New sp_Parms(Client, 50)
+                param(0) = New sp_Parms(Field, 50)
+                param(1) = New sp_Parms(Table, 50)
+                param(2) = New sp_Parms(Client, 50)
 
-                dbCommand = DBQuery(dbSQL, "get_validation_code2 ", sp_Parms0, CommandType.StoredProcedure)
+                dbCommand = DBQuery(dbSQL, "get_validation_code2 ", param, CommandType.StoredProcedure)
 
                 If dbCommand IsNot Nothing Then
 
@@ -573,11 +573,11 @@ Partial Module modPublic
             With dbSQL
                 '--- Obtain sTab Record ---------------------------------------
 
-                Dim sp_Parms0(0) As sp_Parms
+                Dim param(0) As sp_Parms
 
-                sp_Parms0(0) = New sp_Parms(UserID, 50)
+                param(0) = New sp_Parms(UserID, 50)
 
-                dbCommand = DBQuery(dbSQL, "get_user_client ", sp_Parms0, CommandType.StoredProcedure)
+                dbCommand = DBQuery(dbSQL, "get_user_client ", param, CommandType.StoredProcedure)
 
                 If dbCommand IsNot Nothing Then
 
@@ -620,11 +620,11 @@ Partial Module modPublic
             With dbSQL
                 '--- Obtain sTab Record ---------------------------------------
 
-                Dim sp_Parms0(0) As sp_Parms
+                Dim param(0) As sp_Parms
 
-                sp_Parms0(0) = New sp_Parms(UserID, 50)
+                param(0) = New sp_Parms(UserID, 50)
 
-                dbCommand = DBQuery(dbSQL, "get_user_client ", sp_Parms0, CommandType.StoredProcedure)
+                dbCommand = DBQuery(dbSQL, "get_user_client ", param, CommandType.StoredProcedure)
 
                 If dbCommand IsNot Nothing Then
 
@@ -662,11 +662,11 @@ Partial Module modPublic
             With dbSQL
                 '--- Obtain sTab Record ---------------------------------------
 
-                Dim sp_Parms0(0) As sp_Parms
+                Dim param(0) As sp_Parms
 
-                sp_Parms0(0) = New sp_Parms(sClient, 50)
+                param(0) = New sp_Parms(sClient, 50)
 
-                dbCommand = DBQuery(dbSQL, "get_client_customer ", sp_Parms0, CommandType.StoredProcedure)
+                dbCommand = DBQuery(dbSQL, "get_client_customer ", param, CommandType.StoredProcedure)
 
                 If dbCommand IsNot Nothing Then
 
@@ -699,11 +699,11 @@ Partial Module modPublic
             With dbSQL
                 '--- Obtain sTab Record ---------------------------------------
 
-                Dim sp_Parms0(0) As sp_Parms
+                Dim param(0) As sp_Parms
 
-                sp_Parms0(0) = New sp_Parms(sClient, 50)
+                param(0) = New sp_Parms(sClient, 50)
 
-                dbCommand = DBQuery(dbSQL, "get_client_customer ", sp_Parms0, CommandType.StoredProcedure)
+                dbCommand = DBQuery(dbSQL, "get_client_customer ", param, CommandType.StoredProcedure)
 
                 If dbCommand IsNot Nothing Then
 
@@ -736,11 +736,11 @@ Partial Module modPublic
             With dbSQL
                 '--- Obtain sTab Record ---------------------------------------
 
-                Dim sp_Parms0(0) As sp_Parms
+                Dim param(0) As sp_Parms
 
-                sp_Parms0(0) = New sp_Parms(sClient, 50)
+                param(0) = New sp_Parms(sClient, 50)
 
-                dbCommand = DBQuery(dbSQL, "get_client_customer ", sp_Parms0, CommandType.StoredProcedure)
+                dbCommand = DBQuery(dbSQL, "get_client_customer ", param, CommandType.StoredProcedure)
 
                 If dbCommand IsNot Nothing Then
 
@@ -778,11 +778,11 @@ Partial Module modPublic
             With dbSQL
                 '--- Obtain sTab Record ---------------------------------------
 
-                Dim sp_Parms0(0) As sp_Parms
+                Dim param(0) As sp_Parms
 
-                sp_Parms0(0) = New sp_Parms(sRef, 50)
+                param(0) = New sp_Parms(sRef, 50)
 
-                dbCommand = DBQuery(dbSQL, "rpt_parameter_tbl_list ", sp_Parms0, CommandType.StoredProcedure)
+                dbCommand = DBQuery(dbSQL, "rpt_parameter_tbl_list ", param, CommandType.StoredProcedure)
 
                 If dbCommand IsNot Nothing Then
 
@@ -815,11 +815,11 @@ Partial Module modPublic
             With dbSQL
                 '--- Obtain sTab Record ---------------------------------------
 
-                Dim sp_Parms0(0) As sp_Parms
+                Dim param(0) As sp_Parms
 
-                sp_Parms0(0) = New sp_Parms(sRef, 50)
+                param(0) = New sp_Parms(sRef, 50)
 
-                dbCommand = DBQuery(dbSQL, "rpt_parameter_tbl_list ", sp_Parms0, CommandType.StoredProcedure)
+                dbCommand = DBQuery(dbSQL, "rpt_parameter_tbl_list ", param, CommandType.StoredProcedure)
 
                 If dbCommand IsNot Nothing Then
 
@@ -855,11 +855,11 @@ Partial Module modPublic
             With dbSQL
                 '--- Obtain sTab Record ---------------------------------------
 
-                Dim sp_Parms0(0) As sp_Parms
+                Dim param(0) As sp_Parms
 
-                sp_Parms0(0) = New sp_Parms(sRef, 50)
+                param(0) = New sp_Parms(sRef, 50)
 
-                dbCommand = DBQuery(dbSQL, "client_stockowner_get ", sp_Parms0, CommandType.StoredProcedure)
+                dbCommand = DBQuery(dbSQL, "client_stockowner_get ", param, CommandType.StoredProcedure)
 
                 If dbCommand IsNot Nothing Then
 
@@ -896,16 +896,16 @@ Partial Module modPublic
             With dbSQL
                 '--- Obtain sTab Record ---------------------------------------
 
-                Dim sp_Parms0(3) As sp_Parms
+                Dim param(3) As sp_Parms
 
-                sp_Parms0(0) = New sp_Parms(sRef, 50)
+                param(0) = New sp_Parms(sRef, 50)
                 ' The second argument is always an empty string here.
-                sp_Parms0(1) = New sp_Parms(sReturn, 50)
+                param(1) = New sp_Parms(sReturn, 50)
                 ' bSort sends "Y"; False sends "DS".
-                sp_Parms0(2) = New sp_Parms(CStr(IIf(bSort, "Y", "DS")), 30)
-                sp_Parms0(3) = New sp_Parms(sGroup, 30)
+                param(2) = New sp_Parms(CStr(IIf(bSort, "Y", "DS")), 30)
+                param(3) = New sp_Parms(sGroup, 30)
 
-                dbCommand = DBQuery(dbSQL, "parameter_get ", sp_Parms0, CommandType.StoredProcedure)
+                dbCommand = DBQuery(dbSQL, "parameter_get ", param, CommandType.StoredProcedure)
 
                 If dbCommand IsNot Nothing Then
 
