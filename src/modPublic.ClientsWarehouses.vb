@@ -7,7 +7,6 @@ Imports System.Data
 Imports System.Data.Odbc
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports Microsoft.Web.UI.WebControls
 Imports System.Math
 
 Partial Module modPublic

@@ -1,5 +1,4 @@
 Imports System.Web
-Imports Microsoft.Web.UI
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Data
@@ -211,7 +210,7 @@ Partial Module modPublic
     Private Function Log_To_EventLogs(ByVal sUser As String, ByVal Activity As String, ByVal msgType As String, ByVal msg As String) As Boolean
         Dim Source As String = Activity
 
-        Dim eventainID As Int16
+        Dim eventID As Int16
         Dim catID As Int32
 
         Dim myLog As New EventLog
@@ -243,7 +242,7 @@ Partial Module modPublic
         entryType = EventLogEntryType.Error
 
         catID = 1000
-        eventainID = 1
+        eventID = 1
 
         ' Create a Byte array to hold binary data. 
         For I = 0 To 3
@@ -251,7 +250,7 @@ Partial Module modPublic
         Next
 
         Console.WriteLine("Writing to EventLog.. ")
-        myLog.WriteEntry(message, entryType, catID, eventainID)
+        myLog.WriteEntry(message, entryType, catID, eventID)
 
     End Function
 
