@@ -10,11 +10,11 @@ Public Class Authorization
                        ByVal Maker As String) As Boolean
 
 
-        Dim Auth_Status As New EncryptLib.Cipher
+        Dim Crypt As New EncryptLib.Cipher
 
         ' Only iPOK counts as approval; any other result from Check_Password makes this return
         ' False.
-        If Auth_Status.Check_Password(Maker, Authoriser, AuthPswd, CfmPswd) = EncryptLib.Cipher.PasswordErrorNum.iPOK Then
+        If Crypt.Check_Password(Maker, Authoriser, AuthPswd, CfmPswd) = EncryptLib.Cipher.PasswordErrorNum.iPOK Then
             Return True
         End If
 

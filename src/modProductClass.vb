@@ -903,10 +903,8 @@ Public Class modProductClass
     ''' item measurement properties and ItemQty_Selected first. The pallet properties are not sent.
     ''' </summary>
     Public Sub ItemUOM2LevelUpdate(ByVal Connect As String, ByVal UserID As String)
-        Dim SQLstatus As Integer
         Dim cn As OdbcConnection
         cn = OpenConnection(Connect)
-        SQLstatus = SQL_Failure
         ' A call that fails before the procedure answers reports -1, not an earlier call's result.
         cls_SQLstatus = SQL_Failure : cls_SQLmsg = ""
         Dim dread As OdbcDataReader = Nothing
@@ -1074,12 +1072,9 @@ Public Class modProductClass
     ''' properties, such as ShelfLife or Tolerance, are held here.
     ''' </summary>
     Public Sub ItemCodeUpdate(ByVal Connect As String, ByVal UserID As String)
-        Dim SQLstatus As Integer
         Dim cn As OdbcConnection
         cn = OpenConnection(Connect)
-        SQLstatus = SQL_Failure
         Dim dread As OdbcDataReader = Nothing
-        Dim SQLmsg As String = ""
         ' A call that fails before the procedure answers reports -1, not an earlier call's result.
         cls_SQLstatus = SQL_Failure : cls_SQLmsg = ""
         Try
