@@ -244,8 +244,8 @@ Partial Module modPublic
     ''' </summary>
     Private Function clean_msg(ByVal msg As String) As String
         msg = msg.Replace("'", "\'")
-        msg = msg.Replace(Convert.ToChar(10), "\n")
-        msg = msg.Replace(Convert.ToChar(13), "\r")
+        msg = msg.Replace(vbLf, "\n")
+        msg = msg.Replace(vbCr, "\r")
         Return msg
     End Function
 
