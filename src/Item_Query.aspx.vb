@@ -655,7 +655,7 @@ Public Class Item_Query
 
     End Sub
 
-    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load, Me.Load
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' This runs before the postback exit because fields are not kept between requests, and
         ' every later handler needs UserAccount and Connect. It requires a "User Account" session
