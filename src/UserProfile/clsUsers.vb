@@ -52,7 +52,7 @@ Public Class AddressInfo
             _Address_Line_3 = _Address_Line_3 & Country.ToString & " " & Zip_Code.ToString
             ' Lines are joined with CRLF. An empty field still leaves its separating space, so a
             ' blank Block_No gives " Street" as line one.
-            Return _Address_Line_1.ToString & vbCrLf & _Address_Line_2.ToString & vbCrLf & _Address_Line_3.ToString
+            Return _Address_Line_1 & vbCrLf & _Address_Line_2 & vbCrLf & _Address_Line_3
         End Get
     End Property
 
