@@ -134,7 +134,7 @@ Public Class Item_Query
 
         ' Find is enabled only when the privilege string holds a capital "S". The match is
         ' case-sensitive: "RS" enables it, "rs" does not.
-        btnFind.Disabled = CBool(IIf(UserAccount.User.UserPrivilege.IndexOf("S") >= 0, False, True))
+        btnFind.Disabled = UserAccount.User.UserPrivilege.IndexOf("S") < 0
 
     End Sub
 
